@@ -24,7 +24,7 @@ Partial Public Module UserCode
     ''' Finishes the list only when at least one process list number is filled; a missing side needs
     ''' a Yes to go on, and none at all is refused.
     ''' </summary>
-    Sub Click_50242144(ByVal e As ControlEventArgs)
+    Sub Click_50242144(ByVal e As Foxtable.ControlEventArgs)
 
         ' The four branches cover every filled/empty combination of the two list numbers.
         If e.Form.Controls("前工序清单编号").Value Is Nothing And Not e.Form.Controls("后工序清单编号").Value Is Nothing Then
@@ -85,7 +85,7 @@ Partial Public Module UserCode
     ''' <summary>
     ''' Same check as MouseDown_56f8226d, run again when the 机型 selection changes.
     ''' </summary>
-    Sub SelectedIndexChanged_56f8226d(ByVal e As ControlEventArgs)
+    Sub SelectedIndexChanged_56f8226d(ByVal e As Foxtable.ControlEventArgs)
 
         Dim combo1 As WinForm.ComboBox = e.Form.Controls("机型")
         Dim freemark As WinForm.TextBox = e.Form.Controls("清单编号")

@@ -1,0 +1,54 @@
+' Test helper: opens the project as the start does, on a fresh data file, and answers the real
+' Windows Forms message boxes, recording their text.
+<Assembly: Apartment(Threading.ApartmentState.STA)>
+
+Public Module Host
+    Public ReadOnly Messages As New List(Of String)
+    Public ReadOnly Answers As New Queue(Of DialogResult)
+    Private WithEvents Watcher As New Timer With {.Interval = 50}
+
+    ''' <summary>Signs the user in and opens the project on an empty data file.</summary>
+    Public Sub Open(name As String, Optional group As String = "")
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList() : f.Close() : Next
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "project-" & Guid.NewGuid().ToString("N"))
+        Dim source = IO.Path.Combine(TestContext.CurrentContext.TestDirectory, "../../../../../project")
+        IO.Directory.CreateDirectory(IO.Path.Combine(folder, "images"))
+        For Each f In IO.Directory.GetFiles(source, "*", IO.SearchOption.AllDirectories).Where(Function(x) Not x.EndsWith("settings.txt"))
+            IO.File.Copy(f, IO.Path.Combine(folder, f.Substring(source.Length + 1)))
+        Next
+        IO.File.WriteAllLines(IO.Path.Combine(folder, "settings.txt"), {"data=" & IO.Path.Combine(folder, "data.xml"), "output=" & IO.Path.Combine(folder, "output")})
+        User.Name = name
+        User.Group = group
+        Messages.Clear()
+        Answers.Clear()
+        Project.Open(folder, Reflection.Assembly.Load("App"), Reflection.Assembly.Load("My"))
+        Project.MainWindow.Show()
+        Watcher.Start()
+    End Sub
+
+    ''' <summary>Reopens the project on the same data file, as a restart does.</summary>
+    Public Sub Restart()
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList() : f.Close() : Next
+        Project.Open(Project.Folder, Reflection.Assembly.Load("App"), Reflection.Assembly.Load("My"))
+        Project.MainWindow.Show()
+    End Sub
+
+    Private Sub Answer() Handles Watcher.Tick
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+            Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+            f.DialogResult = If(Answers.Count > 0, Answers.Dequeue(), DialogResult.OK)
+        Next
+    End Sub
+
+    Public Sub Ribbon(caption As String)
+        Project.MainWindow.Ribbon.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = caption).PerformClick()
+    End Sub
+
+    Public Function Control(form As String, name As String) As Object
+        Return Forms(form).Controls(name)
+    End Function
+
+    Public Sub Click(form As String, name As String)
+        CType(Control(form, name).BaseControl, System.Windows.Forms.Button).PerformClick()
+    End Sub
+End Module
