@@ -361,7 +361,7 @@ Namespace Foxtable.WinForm
                     Return p
                 Case "TreeView" : Return New TreeView(name)
                 Case "Grid"
-                    Dim tableName = If(o.ContainsKey("src"), Me.Name & "_" & name, name)
+                    Dim tableName = If(o.ContainsKey("src"), Me.Name & "_" & name, If(o.ContainsKey("table"), o("table"), name))
                     If Not Tables.ContainsKey(tableName) Then Project.AddTable(New DataTable(tableName, o("src")))
                     Return New Grid(name, Tables(tableName))
             End Select

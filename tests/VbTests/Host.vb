@@ -40,6 +40,16 @@ Public Module Host
         Next
     End Sub
 
+    ''' <summary>Stores rows made for a test: column names, then the values row by row.</summary>
+    Public Sub Seed(table As String, columns As String, ParamArray values As Object())
+        Dim names = columns.Split(","c)
+        For i = 0 To values.Length - 1 Step names.Length
+            Dim r = DataTables(table).AddNew()
+            For j = 0 To names.Length - 1 : r(names(j)) = values(i + j) : Next
+        Next
+        DataTables(table).Save()
+    End Sub
+
     Public Sub Ribbon(caption As String)
         Project.MainWindow.Ribbon.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = caption).PerformClick()
     End Sub
@@ -50,5 +60,27 @@ Public Module Host
 
     Public Sub Click(form As String, name As String)
         CType(Control(form, name).BaseControl, System.Windows.Forms.Button).PerformClick()
+    End Sub
+End Module
+
+Public Module Typing
+    ''' <summary>Types a value into a grid cell, as a user does, and leaves the row.</summary>
+    Public Sub TypeCell(grid As Object, row As Integer, column As String, value As Object)
+        Dim g = CType(grid.BaseControl, DataGridView)
+        g.CurrentCell = g.Rows(row).Cells(column)
+        g.BeginEdit(True)
+        g.EditingControl.Text = value
+        g.EndEdit()
+        g.BindingContext(g.DataSource).EndCurrentEdit()
+    End Sub
+
+    ''' <summary>Raises a control's event through its protected On... method, as Windows Forms does.</summary>
+    Public Sub Raise(control As Control, method As String, args As EventArgs)
+        control.GetType().GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, New Object() {args})
+    End Sub
+
+    Public Sub Choose(form As String, combo As String, value As String)
+        Dim c = CType(Control(form, combo).BaseControl, ComboBox)
+        c.SelectedIndex = c.Items.IndexOf(value)
     End Sub
 End Module
