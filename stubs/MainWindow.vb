@@ -71,7 +71,7 @@ Namespace Foxtable
         Public ReadOnly Tabs As New WF.TabControl With {.Dock = WF.DockStyle.Fill}
         Public ReadOnly Grids As New Dictionary(Of Table, WF.DataGridView)
         Public ReadOnly Status As WF.ToolStripStatusLabel() = {New WF.ToolStripStatusLabel(), New WF.ToolStripStatusLabel(), New WF.ToolStripStatusLabel()}
-        Public ReadOnly Ribbon As New WF.ToolStrip
+        Public ReadOnly Ribbon As New WF.ToolStrip With {.LayoutStyle = WF.ToolStripLayoutStyle.Flow}
         Private ReadOnly timer As New WF.Timer With {.Interval = 1000}
 
         Public Sub New()
