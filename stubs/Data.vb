@@ -311,8 +311,8 @@ Namespace Foxtable
         Public DataTable As DataTable
         Public DataCols As String
         Public Filter As String = ""
-        Public ExcludeExistValue As Boolean = True
-        Public Distinct As Boolean = True
+        Public ExcludeExistValue As Boolean
+        Public Distinct As Boolean
 
         Public Sub Fill()
             Dim src = SourceCols.Split(","c).Select(Function(c) c.Trim()).ToArray()

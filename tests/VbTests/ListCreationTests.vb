@@ -1,0 +1,50 @@
+Public Class ListCreationTests
+    Private Sub OrderInfo()
+        Control("清单生成", "日期").Value = #3/2/2026#
+        Control("清单生成", "制单人").Value = "李工"
+        Control("清单生成", "订单号").Value = "D001"
+    End Sub
+
+    <Test>
+    Public Sub FrontListIsBuiltFromBaseListAndTickedOption()
+        Open("张三", "技术部_工程师")
+        Seed("基础清单", "型号,材料编码,单机量,装入位号,分工,功能",
+             "M1", "A01", 2.0, "R1 R2", "插件", "总清单",
+             "M1", "A02", 1.0, "C1", "插件", "总清单",
+             "M1", "A03", 1.0, "U1", "贴片", "总清单",
+             "M2", "Z99", 1.0, "X1", "插件", "总清单")
+        Seed("可选功能", "型号,材料编码,单机量,装入位号,分工,功能",
+             "M1", "A01", -1.0, "R2", "插件", "带YUV",
+             "M1", "Y01", 1.0, "R9", "插件", "带YUV",
+             "M1", "A02", 1.0, "C2", "插件", "带YUV")
+        Ribbon("清单生成")
+        Click("清单生成", "创建前工序清单")
+        Assert.That(Messages, [Is].EqualTo({"请输入完整的订单信息"}))
+        Assert.That(Forms("客户清单生成器").Opened, [Is].False)
+        OrderInfo()
+        Click("清单生成", "创建前工序清单")
+        Assert.That(Control("客户清单生成器", "清单编号").Value, [Is].EqualTo("WP-KG-JGQ-00001"))
+        Assert.That(Control("清单生成", "创建前工序清单").Enabled, [Is].False)
+        Assert.That(Control("客户清单生成器", "型号").ComboList, [Is].EqualTo("M1|M2"))
+        Choose("客户清单生成器", "型号", "M1")
+        Control("客户清单生成器", "功能描述").Value = "带YUV机芯"
+        Control("客户清单生成器", "CBA4").Checked = True
+        Click("客户清单生成器", "生成")
+
+        Dim stored = Foxtable.Store.Table("客户清单").Select("", "[材料编码]")
+        Assert.That(stored.Select(Function(r) $"{r("清单编号")} {r("材料编码")} {r("单机量")} {r("装入位号")} {r("功能")}"),
+            [Is].EqualTo({"WP-KG-JGQ-00001 A01 1 R1 总清单", "WP-KG-JGQ-00001 A02 2 C1 C2 总清单",
+                          "WP-KG-JGQ-00001 A03 1 U1 总清单", "WP-KG-JGQ-00001 Y01 1 R9 总清单"}))
+        Assert.That(Forms("客户清单生成器").Opened, [Is].False)
+        Assert.That(Forms("清单查询修改").Opened, [Is].True)
+        Forms("清单查询修改").Close()
+
+        Answers.Enqueue(DialogResult.Yes)
+        Click("清单生成", "完成")
+        Assert.That(Messages.Last(), [Is].EqualTo("后工序清单没有建立,确定已完成清单创建?"))
+        Assert.That(Forms("清单生成").Opened, [Is].False)
+        Dim row = Foxtable.Store.Table("清单列表").Rows(0)
+        Assert.That({row("订单号"), row("制单人"), row("机芯型号"), row("机芯功能描述"), row("前工序序号"), row("_Locked")},
+            [Is].EqualTo({"D001", "李工", "M1", "带YUV机芯", 1, True}))
+    End Sub
+End Class
