@@ -55,6 +55,12 @@ Namespace Foxtable
             Return Data.Tables(name)
         End Function
 
+        ''' <summary>The rows a WHERE selects; as on the SQL server, '' compared with a date is 1900-01-01.</summary>
+        Public Shared Function [Select](t As System.Data.DataTable, filter As String) As System.Data.DataRow()
+            Return t.Select(Regex.Replace(If(filter, ""), "(\[([^\]]+)\]\s*(?:=|<>|<=|>=|<|>)\s*)''",
+                Function(m) If(t.Columns.Contains(m.Groups(2).Value) AndAlso t.Columns(m.Groups(2).Value).DataType Is GetType(Date), m.Groups(1).Value & "'1900-01-01'", m.Value)))
+        End Function
+
         Public Shared Function Compute(name As String, expr As String, filter As String) As Object
             Dim v = Table(name).Compute(expr, filter)
             Return If(IsDBNull(v), Nothing, v)
@@ -171,7 +177,7 @@ Namespace Foxtable
 
         ''' <summary>Reloads the stored rows that LoadFilter selects; unsaved edits are dropped.</summary>
         Public Sub Load(Optional async As Boolean = False)
-            Load(Store.Table(StoreName).Select(If(LoadFilter, "")))
+            Load(Store.Select(Store.Table(StoreName), LoadFilter))
         End Sub
 
         Friend Sub Load(rows As IEnumerable(Of System.Data.DataRow))

@@ -167,7 +167,7 @@ Namespace Foxtable
                     DataTable.BaseTable.Columns.Add(c.ColumnName, c.DataType, c.Expression)
                 Next
             End If
-            DataTable.Load(source.Select(m.Groups(4).Value))
+            DataTable.Load(Store.Select(source, m.Groups(4).Value))
             AllowEdit = Not [readOnly]
         End Sub
 
