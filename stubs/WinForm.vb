@@ -241,7 +241,8 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Public Sub New(name As String, table As Table)
+        ''' <param name="addRows">True for a form's own table: the user adds rows below the last while it is editable.</param>
+        Public Sub New(name As String, table As Table, Optional addRows As Boolean = False)
             MyBase.New(name, New WF.DataGridView With {.Width = 760, .Height = 260, .AllowUserToAddRows = False})
             Me.Table = table
             Dim g = CType(BaseControl, WF.DataGridView)
@@ -251,6 +252,8 @@ Namespace Foxtable.WinForm
                            If syncing Then Return
                            syncing = True
                            g.ReadOnly = Not table.AllowEdit OrElse readOnlyState = BooleanEnum.True
+                           ' The new-row line only below shown rows: alone, it would become current and add a row itself.
+                           g.AllowUserToAddRows = addRows AndAlso Not g.ReadOnly AndAlso table.View.Count > 0 AndAlso g.Rows.Count > 0
                            For Each c As WF.DataGridViewColumn In g.Columns
                                c.Visible = Not c.Name.StartsWith("_") AndAlso Not table.Hidden.Contains(c.Name)
                            Next
@@ -362,8 +365,9 @@ Namespace Foxtable.WinForm
                 Case "TreeView" : Return New TreeView(name)
                 Case "Grid"
                     Dim tableName = If(o.ContainsKey("src"), Me.Name & "_" & name, If(o.ContainsKey("table"), o("table"), name))
-                    If Not Tables.ContainsKey(tableName) Then Project.AddTable(New DataTable(tableName, o("src")))
-                    Return New Grid(name, Tables(tableName))
+                    ' A form's own table starts empty each time the form opens.
+                    If o.ContainsKey("src") OrElse Not Tables.ContainsKey(tableName) Then Project.AddTable(New DataTable(tableName, o("src")))
+                    Return New Grid(name, Tables(tableName), o.ContainsKey("src"))
             End Select
             Throw New NotSupportedException("control kind " & kind)
         End Function
