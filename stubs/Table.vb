@@ -52,6 +52,7 @@ Namespace Foxtable
         Public ReadOnly View As DataView
         Public ReadOnly Hidden As New HashSet(Of String)
         Public ReadOnly SubtotalGroups As New List(Of SubtotalGroup)
+        Private ReadOnly totals As New List(Of System.Data.DataRow)
         Public GroupAboveData, TreeVisible, SpillNode As Boolean
         Public Font As New System.Drawing.Font("宋体", 9)
         Public TopRow, BottomRow, LeftCol, RightCol As Integer
@@ -67,6 +68,12 @@ Namespace Foxtable
         Public Sub New(table As DataTable)
             Name = table.Name
             DataTable = table
+            ' A subtotal's caption row holds the total of an expression column in a hidden column,
+            ' which the expression then shows.
+            For Each c In table.BaseTable.Columns.Cast(Of DataColumn)().Where(Function(x) x.Expression <> "").ToList()
+                table.BaseTable.Columns.Add("_" & c.ColumnName, c.DataType)
+                c.Expression = "IsNull([_" & c.ColumnName & "], " & c.Expression & ")"
+            Next
             View = New DataView(table.BaseTable)
             AddHandler table.Reloaded, Sub()
                                            undoStack.Clear() : redoStack.Clear()
@@ -171,15 +178,21 @@ Namespace Foxtable
             AllowEdit = Not [readOnly]
         End Sub
 
-        ''' <summary>Adds a caption row below the data for each group, its TotalOn column summed.</summary>
+        ''' <summary>Replaces the caption rows below the data: one for each group, its TotalOn column
+        ''' summed over the data rows. Caption rows are never saved.</summary>
         Public Sub Subtotal(Optional keep As Boolean = False)
+            For Each r In totals
+                If r.RowState <> DataRowState.Detached AndAlso r.RowState <> DataRowState.Deleted Then r.Delete() : r.AcceptChanges()
+            Next
+            totals.Clear()
             For Each g In SubtotalGroups
                 Dim total = DataTable.BaseTable.Compute("Sum([" & g.TotalOn & "])", "")
-                Dim r = DataTable.BaseTable.NewRow()
                 Dim first = Cols.Select(Function(c) c.Name).First(Function(c) DataTable.BaseTable.Columns(c).DataType Is GetType(String))
-                r(first) = g.Caption
-                r(g.TotalOn) = total
-                DataTable.BaseTable.Rows.Add(r)
+                Dim values(DataTable.BaseTable.Columns.Count - 1) As Object
+                values(DataTable.BaseTable.Columns(first).Ordinal) = g.Caption
+                Dim held = If(DataTable.BaseTable.Columns.Contains("_" & g.TotalOn), "_" & g.TotalOn, g.TotalOn)
+                values(DataTable.BaseTable.Columns(held).Ordinal) = total
+                totals.Add(DataTable.BaseTable.LoadDataRow(values, True))
             Next
         End Sub
 
