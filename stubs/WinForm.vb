@@ -255,7 +255,8 @@ Namespace Foxtable.WinForm
                                c.Visible = Not c.Name.StartsWith("_") AndAlso Not table.Hidden.Contains(c.Name)
                            Next
                            Dim col = g.Columns.Cast(Of WF.DataGridViewColumn)().FirstOrDefault(Function(c) c.Visible)
-                           If table.Position >= 0 AndAlso table.Position < g.Rows.Count AndAlso col IsNot Nothing AndAlso
+                           ' While the grid has not yet taken in a row added or deleted, its row numbers are stale.
+                           If table.Position >= 0 AndAlso table.Position < g.Rows.Count AndAlso g.Rows.Count = table.View.Count AndAlso col IsNot Nothing AndAlso
                               (g.CurrentCell Is Nothing OrElse g.CurrentCell.RowIndex <> table.Position) Then
                                Try
                                    g.CurrentCell = g.Rows(table.Position).Cells(If(g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.Visible, g.CurrentCell.ColumnIndex, col.Index))
