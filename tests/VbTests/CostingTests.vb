@@ -10,7 +10,7 @@ Public Class CostingTests
 
     ''' <summary>The cells of a column as the form's grid shows them, top to bottom; a null is Nothing.</summary>
     Private Function Shown(form As String, grid As String, column As String) As Object()
-        Return CType(Control(form, grid).BaseControl, DataGridView).Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+        Return CType(Control(form, grid).BaseControl, DataGridView).Rows.Cast(Of DataGridViewRow)().
             Select(Function(r) If(IsDBNull(r.Cells(column).Value), Nothing, r.Cells(column).Value)).ToArray()
     End Function
 
