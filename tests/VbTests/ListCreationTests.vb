@@ -48,3 +48,50 @@ Public Class ListCreationTests
             [Is].EqualTo({"D001", "李工", "M1", "带YUV机芯", 1, True}))
     End Sub
 End Class
+
+Public Class BackListCreationTests
+    <Test>
+    Public Sub BackListIsBuiltFromStructureListAndChosenParts()
+        Open("开发者")
+        Seed("机壳结构清单对应表", "前壳型号,后壳型号,结构清单编号", "K21", "H21", "S1")
+        Seed("结构清单", "结构清单编号,材料编码,材料名称,型号规格,单机量,说明",
+             "S1", "F1", "前壳全旧料", "K21(黑)", 1.0, "",
+             "S1", "F2", "前壳全新料", "K21(黑)", 1.0, "",
+             "S1", "P1", "排键", "PJ-1", 1.0, "",
+             "S1", "P2", "排键", "PJ-2", 1.0, "",
+             "S1", "G1", "高压环", "HV", 1.0, "",
+             "S1", "B1", "纸箱", "双包", 1.0, "双包箱",
+             "S1", "L1", "螺钉", "M3", 4.0, "")
+        Ribbon("清单生成")
+        Control("清单生成", "日期").Value = #3/2/2026#
+        Control("清单生成", "制单人").Value = "李工"
+        Control("清单生成", "订单号").Value = "D002"
+        Click("清单生成", "创建后工序清单")
+        Assert.That(Control("后工序清单生成器", "清单编号").Value, [Is].EqualTo("WP-KG-HGQ-00001"))
+        Assert.That(Control("清单生成", "创建后工序清单").Enabled, [Is].False)
+        Choose("后工序清单生成器", "排键型号", "")
+        Assert.That(Messages, [Is].Empty)
+        Choose("后工序清单生成器", "机型", "K21")
+        Assert.That(Control("后工序清单生成器", "排键型号").ComboList, [Is].EqualTo("PJ-1|PJ-2"))
+        Assert.That(Control("后工序清单生成器", "后壳型号").ComboList, [Is].EqualTo("H21"))
+        Choose("后工序清单生成器", "排键型号", "PJ-2")
+        Assert.That(Messages, [Is].EqualTo({"请先输入完整清单信息"}))
+        Control("后工序清单生成器", "机型描述").Value = "21寸"
+        Click("后工序清单生成器", "生成")
+        Assert.That(Messages.Last(), [Is].EqualTo("确认选项没有遗漏?"))
+        Assert.That(Foxtable.Store.Table("客户后工序清单").Rows.Count, [Is].EqualTo(0))
+
+        Choose("后工序清单生成器", "前壳用料", "前壳全旧料")
+        Control("后工序清单生成器", "前壳型号").Value = "K21"
+        Control("后工序清单生成器", "前壳喷漆").Value = "黑"
+        Choose("后工序清单生成器", "有无高压环", "无")
+        Control("后工序清单生成器", "复选遥控器").Checked = True
+        Answers.Enqueue(DialogResult.Yes)
+        Click("后工序清单生成器", "生成")
+        Dim stored = Foxtable.Store.Table("客户后工序清单").Select("", "[材料编码]")
+        Assert.That(stored.Select(Function(r) $"{r("清单编号")} {r("材料编码")} {r("单机量")}"),
+            [Is].EqualTo({"WP-KG-HGQ-00001 2.K. 1", "WP-KG-HGQ-00001 F1 1", "WP-KG-HGQ-00001 L1 4", "WP-KG-HGQ-00001 P2 1"}))
+        Assert.That(Forms("后工序清单查询修改").Opened, [Is].True)
+        Assert.That(Tables("清单列表").Current("机壳型号"), [Is].EqualTo("K21"))
+    End Sub
+End Class
