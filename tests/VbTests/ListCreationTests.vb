@@ -26,6 +26,9 @@ Public Class ListCreationTests
         Assert.That(Control("客户清单生成器", "清单编号").Value, [Is].EqualTo("WP-KG-JGQ-00001"))
         Assert.That(Control("清单生成", "创建前工序清单").Enabled, [Is].False)
         Assert.That(Control("客户清单生成器", "型号").ComboList, [Is].EqualTo("M1|M2"))
+        Raise(Control("客户清单生成器", "CBA4").BaseControl, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+        Click("客户清单生成器", "生成")
+        Assert.That(Messages.Skip(1), [Is].EqualTo({"请先输入完整清单信息", "请先输入完整清单信息"}))
         Choose("客户清单生成器", "型号", "M1")
         Control("客户清单生成器", "功能描述").Value = "带YUV机芯"
         Control("客户清单生成器", "CBA4").Checked = True
@@ -46,6 +49,68 @@ Public Class ListCreationTests
         Dim row = Foxtable.Store.Table("清单列表").Rows(0)
         Assert.That({row("订单号"), row("制单人"), row("机芯型号"), row("机芯功能描述"), row("前工序序号"), row("_Locked")},
             [Is].EqualTo({"D001", "李工", "M1", "带YUV机芯", 1, True}))
+    End Sub
+    <Test>
+    Public Sub OrderFormButtonsCancelAndFinishRules()
+        Open("开发者")
+        Seed("清单列表", "订单号", "D000")
+        Restart()
+        Ribbon("清单生成")
+        Assert.That(Control("清单生成", "订单临时更改单号").Enabled, [Is].False)
+        Click("清单生成", "启用临时更改单号")
+        Assert.That(Control("清单生成", "订单临时更改单号").Enabled, [Is].True)
+        Click("清单生成", "禁用临时更改单号")
+        Assert.That(Control("清单生成", "订单临时更改单号").Enabled, [Is].False)
+        Click("清单生成", "完成")
+        Assert.That(Messages, [Is].EqualTo({"请先创建清单"}))
+        Click("清单生成", "取消")
+        Assert.That(Forms("清单生成").Opened, [Is].False)
+        Assert.That(Tables("清单列表").Rows.Count, [Is].EqualTo(1))
+
+        Ribbon("清单生成")
+        OrderInfo()
+        Click("清单生成", "创建前工序清单")
+        Click("客户清单生成器", "取消")
+        Assert.That(Forms("客户清单生成器").Opened, [Is].False)
+        Assert.That(Control("清单生成", "前工序清单编号").Value, [Is].Null)
+        Assert.That(Control("清单生成", "创建前工序清单").Enabled, [Is].True)
+        Forms("清单生成").Close()
+        Dim row = Foxtable.Store.Table("清单列表").Rows(1)
+        Assert.That({row("订单号"), row("前工序清单编号"), row("前工序序号")}, [Is].EqualTo({"D001", DBNull.Value, DBNull.Value}))
+        Assert.That(Tables("清单列表").Current.Locked, [Is].True)
+    End Sub
+
+    <Test>
+    Public Sub ControlledChangeOrderRowsJoinTheFrontList()
+        Open("开发者")
+        Seed("基础清单", "型号,材料编码,单机量,装入位号,分工,功能", "M1", "A01", 2.0, "R1 R2", "插件", "总清单")
+        Seed("技术文件更改单列表", "技术文件更改单号,是否受控", "WP-KG-QG-00001", True, "WP-KG-QG-00002", False)
+        Seed("技术文件更改", "更改单号,功能,材料编码,单机量,装入位号,分工",
+             "WP-KG-QG-00001", "配管参数/客户要求", "A01", -1.0, "R2", "插件",
+             "WP-KG-QG-00001", "配管参数/客户要求", "N01", 1.0, "R7", "插件",
+             "WP-KG-QG-00002", "配管参数/客户要求", "Z01", 1.0, "R8", "插件")
+        Ribbon("清单生成")
+        OrderInfo()
+        Click("清单生成", "创建前工序清单")
+        Assert.That(Control("客户清单生成器", "更改单号").ComboList, [Is].EqualTo("WP-KG-QG-00001"))
+        Control("客户清单生成器", "CBA99").Checked = True
+        Control("客户清单生成器", "CBA99").Checked = False
+        Assert.That(Control("客户清单生成器", "更改单号").Visible, [Is].False)
+        Assert.That(Control("客户清单生成器", "配管参数/客户要求").Enabled, [Is].False)
+        Control("客户清单生成器", "CBA99").Checked = True
+        Assert.That(Control("客户清单生成器", "更改单号").Visible, [Is].True)
+        Choose("客户清单生成器", "更改单号", "WP-KG-QG-00001")
+        Assert.That(Tables("客户清单生成器_配管参数/客户要求").Rows.Select(Function(r) r("材料编码")), [Is].EqualTo({"A01", "N01"}))
+        Assert.That(Tables("客户清单生成器_配管参数/客户要求").Cols("功能").Visible, [Is].False)
+        Choose("客户清单生成器", "型号", "M1")
+        Control("客户清单生成器", "功能描述").Value = "配管"
+        Click("客户清单生成器", "生成")
+        Dim stored = Foxtable.Store.Table("客户清单").Select("", "[材料编码]")
+        Assert.That(stored.Select(Function(r) $"{r("材料编码")} {r("单机量")} {r("装入位号")} {r("功能")}"),
+            [Is].EqualTo({"A01 1 R1 总清单", "N01 1 R7 总清单"}))
+        Answers.Enqueue(DialogResult.Yes)
+        Click("清单生成", "完成")
+        Assert.That(Foxtable.Store.Table("清单列表").Rows(0)("技术文件更改单号"), [Is].EqualTo("WP-KG-QG-00001"))
     End Sub
 End Class
 
