@@ -77,14 +77,15 @@ Namespace Foxtable
             BaseRow = row
         End Sub
 
+        ''' <summary>A cell by column name, or by position among the columns Cols lists (the "_" ones left out).</summary>
         Default Public Property Item(name As Object) As Object
             Get
-                Dim v = If(TypeOf name Is Integer, BaseRow(CInt(name)), BaseRow(CStr(name)))
+                Dim v = BaseRow(Column(name))
                 Return If(IsDBNull(v), Nothing, v)
             End Get
             Set(value As Object)
                 If Locked Then Return
-                Dim col = If(TypeOf name Is Integer, BaseRow.Table.Columns(CInt(name)), BaseRow.Table.Columns(CStr(name)))
+                Dim col = Column(name)
                 If value Is Nothing OrElse (TypeOf value Is String AndAlso value = "" AndAlso col.DataType IsNot GetType(String)) Then
                     BaseRow(col) = DBNull.Value
                 Else
@@ -92,6 +93,11 @@ Namespace Foxtable
                 End If
             End Set
         End Property
+
+        Private Function Column(name As Object) As DataColumn
+            If TypeOf name IsNot Integer Then Return BaseRow.Table.Columns(CStr(name))
+            Return BaseRow.Table.Columns.Cast(Of DataColumn)().Where(Function(c) Not c.ColumnName.StartsWith("_")).ElementAt(CInt(name))
+        End Function
 
         Public Property Locked As Boolean
             Get
