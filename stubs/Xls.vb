@@ -22,7 +22,7 @@ Namespace Foxtable.XLS
                 ElseIf TypeOf v Is Double OrElse TypeOf v Is Integer OrElse TypeOf v Is Decimal OrElse TypeOf v Is Single Then
                     cell.SetCellValue(CDbl(v))
                 Else
-                    cell.SetCellValue(Convert.ToString(v))
+                    cell.SetCellValue(CStr(v)) ' as VB shows it: a date without its midnight time
                 End If
             End Set
         End Property
@@ -74,10 +74,12 @@ Namespace Foxtable
         Public Sub Start()
             Dim opener = Environment.GetEnvironmentVariable("PATH").Split(IO.Path.PathSeparator).
                 Select(Function(d) IO.Path.Combine(d, "xdg-open")).FirstOrDefault(Function(p) IO.File.Exists(p))
+            ' The file as this machine names it ("c:\reports\x.xls" is ./c:/reports/x.xls under MONO_IOMAP=all).
+            Dim path = IO.Path.GetFullPath(File.Replace("\"c, IO.Path.DirectorySeparatorChar))
             If opener Is Nothing Then
-                Console.WriteLine(IO.Path.GetFullPath(File))
+                Console.WriteLine(path)
             Else
-                System.Diagnostics.Process.Start(opener, """" & File & """")
+                System.Diagnostics.Process.Start(opener, """" & path & """")
             End If
         End Sub
     End Class
