@@ -320,12 +320,16 @@ Namespace Foxtable.WinForm
                 Dim o = words.Skip(2).Where(Function(w) w.Contains("=")).ToDictionary(Function(w) w.Split("="c)(0), Function(w) w.Substring(w.IndexOf("=") + 1))
                 Dim c = Create(words(0), words(1), o)
                 items(words(1)) = c
+                ' An input control stands beside a caption of its name.
+                Dim place As WF.Control = c.BaseControl
                 If TypeOf c Is TextBox OrElse TypeOf c Is ComboBox OrElse TypeOf c Is DateTimePicker OrElse TypeOf c Is Grid Then
-                    panel.Controls.Add(New WF.Label With {.Text = words(1), .AutoSize = True})
+                    place = New WF.FlowLayoutPanel With {.AutoSize = True, .WrapContents = False}
+                    place.Controls.Add(New WF.Label With {.Text = words(1), .AutoSize = True})
+                    place.Controls.Add(c.BaseControl)
                 End If
-                panel.Controls.Add(c.BaseControl)
-                If TypeOf c Is Grid Then panel.SetFlowBreak(c.BaseControl, True)
-                If o.ContainsKey("text") Then c.Text = o("text")
+                panel.Controls.Add(place)
+                If TypeOf c Is Grid Then panel.SetFlowBreak(place, True)
+                If o.ContainsKey("text") OrElse TypeOf c Is Button Then c.Text = If(o.ContainsKey("text"), o("text"), words(1))
                 If o.ContainsKey("enabled") Then c.Enabled = CBool(o("enabled"))
                 If o.ContainsKey("list") Then CType(c, ComboBox).ComboList = o("list")
                 If o.ContainsKey("bind") Then c.Bind(Tables(o("bind").Split("."c)(0)), o("bind").Split("."c)(1))
