@@ -191,7 +191,9 @@ Namespace Foxtable
             End Sub
 
             Public Shared Sub Delete()
-                CurrentTable.Current.Delete()
+                Dim t = CurrentTable, position = t.Position
+                t.Current.Delete()
+                t.Position = position ' the next row becomes current (Mono's grid moves one row too far)
             End Sub
 
             Public Shared Sub MoveUp()
@@ -206,10 +208,7 @@ Namespace Foxtable
                 Dim t = CurrentTable
                 Dim other = t.Position + offset
                 If other < 0 OrElse other >= t.View.Count Then Return
-                Dim a = t.View(t.Position).Row, b = t.View(other).Row
-                Dim values = a.ItemArray
-                a.ItemArray = b.ItemArray
-                b.ItemArray = values
+                t.Swap(t.View(t.Position).Row, t.View(other).Row)
                 t.Position = other
             End Sub
 
@@ -236,10 +235,17 @@ Namespace Foxtable
                 Dim i = visible.IndexOf(c) + offset
                 If i < 0 OrElse i >= visible.Count Then Return
                 Dim ordinal = CurrentTable.DataTable.BaseTable.Columns(visible(i).Name).Ordinal
-                Dim other = visible(i).DisplayIndex
-                visible(i).DisplayIndex = c.DisplayIndex
-                c.DisplayIndex = other
                 CurrentTable.DataTable.BaseTable.Columns(c.Name).SetOrdinal(ordinal)
+                ' The grid's columns follow the table's new order when it is bound again (Mono's
+                ' DisplayIndex does not shift the other columns); widths, frozen state and the cell stay.
+                Dim kept = Grid.Columns.Cast(Of WF.DataGridViewColumn)().ToDictionary(Function(x) x.Name, Function(x) {x.Width, If(x.Frozen, 1, 0)})
+                Dim row = Grid.CurrentCell.RowIndex
+                Grid.DataSource = Nothing
+                Grid.DataSource = CurrentTable.View
+                For Each x As WF.DataGridViewColumn In Grid.Columns
+                    x.Width = kept(x.Name)(0) : x.Frozen = kept(x.Name)(1) = 1
+                Next
+                Grid.CurrentCell = Grid.Rows(row).Cells(c.Name)
             End Sub
 
             Public Shared Sub Hide()
@@ -275,8 +281,8 @@ Namespace Foxtable
             End Sub
 
             Public Shared Sub Copy()
-                Dim v = CurrentTable.Current(ColumnName)
-                WF.Clipboard.SetText(If(v Is Nothing, "", Convert.ToString(v)))
+                Dim text = Convert.ToString(CurrentTable.Current(ColumnName))
+                If text = "" Then WF.Clipboard.Clear() Else WF.Clipboard.SetText(text)
             End Sub
 
             Public Shared Sub Cut()
@@ -291,15 +297,22 @@ Namespace Foxtable
 
         Public Class Sort
             Public Shared Sub Ascending()
-                CurrentTable.Sort = "[" & ColumnName & "] ASC"
+                By(" ASC")
             End Sub
 
             Public Shared Sub Descending()
-                CurrentTable.Sort = "[" & ColumnName & "] DESC"
+                By(" DESC")
             End Sub
 
             Public Shared Sub UnSort()
-                CurrentTable.Sort = ""
+                By("")
+            End Sub
+
+            ''' <summary>Sorts on the current column, or unsorts; the cell stays in that column.</summary>
+            Private Shared Sub By(order As String)
+                Dim name = ColumnName
+                CurrentTable.Sort = If(order = "", "", "[" & name & "]" & order)
+                If CurrentTable.Position >= 0 Then Grid.CurrentCell = Grid.Rows(CurrentTable.Position).Cells(name)
             End Sub
         End Class
 

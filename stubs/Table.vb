@@ -74,7 +74,7 @@ Namespace Foxtable
                                            OnChanged()
                                        End Sub
             AddHandler table.BaseTable.ColumnChanging, Sub(s, e)
-                                                           If Not replaying AndAlso e.Row.RowState <> DataRowState.Detached Then
+                                                           If Not replaying AndAlso e.Row.RowState <> DataRowState.Detached AndAlso Not e.Column.ColumnName.StartsWith("_") Then
                                                                undoStack.Push({e.Row, e.Column.ColumnName, e.Row(e.Column), e.ProposedValue})
                                                                redoStack.Clear()
                                                            End If
@@ -205,6 +205,19 @@ Namespace Foxtable
             replaying = False
             Dim target = If(undo, redoStack, undoStack)
             target.Push(edit)
+        End Sub
+
+        ''' <summary>Swaps two rows' contents (so they trade places in the grid); their edit history goes with them.</summary>
+        Friend Sub Swap(a As System.Data.DataRow, b As System.Data.DataRow)
+            Dim values = Function(r As System.Data.DataRow) r.ItemArray.Select(Function(v, i) If(r.Table.Columns(i).Expression = "", v, Nothing)).ToArray()
+            Dim first = values(a)
+            replaying = True
+            a.ItemArray = values(b)
+            b.ItemArray = first
+            replaying = False
+            For Each edit In undoStack.Concat(redoStack)
+                edit(0) = If(edit(0) Is a, b, If(edit(0) Is b, a, edit(0)))
+            Next
         End Sub
     End Class
 

@@ -256,7 +256,7 @@ Namespace Foxtable.WinForm
                            Next
                            Dim col = g.Columns.Cast(Of WF.DataGridViewColumn)().FirstOrDefault(Function(c) c.Visible)
                            If table.Position >= 0 AndAlso table.Position < g.Rows.Count AndAlso col IsNot Nothing AndAlso
-                              (g.CurrentCell Is Nothing OrElse g.CurrentCell.RowIndex <> table.Position) Then
+                              (g.CurrentCell Is Nothing OrElse g.CurrentCell.RowIndex <> table.Position OrElse Not g.CurrentCell.Visible) Then
                                Try
                                    g.CurrentCell = g.Rows(table.Position).Cells(If(g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.Visible, g.CurrentCell.ColumnIndex, col.Index))
                                Catch ex As InvalidOperationException
