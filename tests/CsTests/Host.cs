@@ -1,5 +1,5 @@
 // Test helper: opens the project as the start does, on a fresh data file, and answers the real
-// Windows Forms message boxes, recording their text.
+// Windows Forms message boxes (recording their text) and input boxes (with Inputs).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -15,6 +15,7 @@ public static class Host
 {
     public static readonly List<string> Messages = new List<string>();
     public static readonly Queue<DialogResult> Answers = new Queue<DialogResult>();
+    public static readonly Queue<string> Inputs = new Queue<string>();
     static readonly Timer watcher = new Timer { Interval = 50 };
 
     static Host()
@@ -25,6 +26,11 @@ public static class Host
             {
                 Messages.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
                 f.DialogResult = Answers.Count > 0 ? Answers.Dequeue() : DialogResult.OK;
+            }
+            foreach (var f in Application.OpenForms.Cast<Form>().Where(x => x.Modal && x.GetType() == typeof(Form) && Inputs.Count > 0).ToList())
+            {
+                f.Controls.OfType<TextBox>().Single().Text = Inputs.Dequeue();
+                ((Button)f.AcceptButton).PerformClick();
             }
         };
     }
@@ -43,6 +49,9 @@ public static class Host
         GlobalProperties.User.Group = group;
         Messages.Clear();
         Answers.Clear();
+        Inputs.Clear();
+        // A fresh start: the code keeps no quick-access buttons of an earlier main window.
+        foreach (var f in Assembly.Load("My").GetType("UserCode").GetFields(BindingFlags.NonPublic | BindingFlags.Static)) f.SetValue(null, null);
         Project.Open(folder, Assembly.Load("App"), Assembly.Load("My"));
         Project.MainWindow.Show();
         watcher.Start();
@@ -52,4 +61,31 @@ public static class Host
         strip.Items.Cast<ToolStripItem>().First(i => i.Text == caption);
 
     public static void Ribbon(string caption) => Item(Project.MainWindow.Ribbon, caption).PerformClick();
+
+    /// <summary>Shows the table's tab; its grid.</summary>
+    public static DataGridView Tab(string table)
+    {
+        var w = Project.MainWindow;
+        w.Tabs.SelectedTab = w.Tabs.TabPages.Cast<TabPage>().First(p => p.Text == table);
+        return w.Grids[GlobalProperties.Tables[table]];
+    }
+
+    /// <summary>Clicks an item of the grid context menu on the current table.</summary>
+    public static void Context(string caption) => Item(Project.MainWindow.CurrentGrid.ContextMenuStrip, caption).PerformClick();
+
+    public static void TypeCell(DataGridView g, int row, string column, string text)
+    {
+        g.CurrentCell = g.Rows[row].Cells[column];
+        g.BeginEdit(true);
+        g.EditingControl.Text = text;
+        g.EndEdit();
+        g.BindingContext[g.DataSource].EndCurrentEdit();
+    }
+
+    /// <summary>Lets the main window run (its timer ticks once a second).</summary>
+    public static void Wait(int milliseconds)
+    {
+        var end = DateTime.Now.AddMilliseconds(milliseconds);
+        while (DateTime.Now < end) { Application.DoEvents(); System.Threading.Thread.Sleep(10); }
+    }
 }
