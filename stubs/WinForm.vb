@@ -260,7 +260,7 @@ Namespace Foxtable.WinForm
                            Dim col = g.Columns.Cast(Of WF.DataGridViewColumn)().FirstOrDefault(Function(c) c.Visible)
                            ' While the grid has not yet taken in a row added or deleted, its row numbers are stale.
                            If table.Position >= 0 AndAlso table.Position < g.Rows.Count AndAlso g.Rows.Count = table.View.Count AndAlso col IsNot Nothing AndAlso
-                              (g.CurrentCell Is Nothing OrElse g.CurrentCell.RowIndex <> table.Position) Then
+                              (g.CurrentCell Is Nothing OrElse g.CurrentCell.RowIndex <> table.Position OrElse Not g.CurrentCell.Visible) Then
                                Try
                                    g.CurrentCell = g.Rows(table.Position).Cells(If(g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.Visible, g.CurrentCell.ColumnIndex, col.Index))
                                Catch ex As InvalidOperationException
