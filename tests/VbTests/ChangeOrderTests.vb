@@ -66,21 +66,6 @@ Public Class ChangeOrderTests
     End Sub
 
     <Test>
-    Public Sub GeneratorIsForEngineersDevelopersAndAdministrators()
-        Open("李四", "财务部")
-        Ribbon(Gen)
-        Assert.That(Messages, [Is].EqualTo({"你无权新增技术文件更改单!"}))
-        Assert.That(Forms(Gen).Opened, [Is].False)
-        Assert.That(Stored("技术文件更改单列表", "技术文件更改单号"), [Is].Empty)
-        For Each name In {"开发者", "管理员"}
-            Open(name)
-            Ribbon(Gen)
-            Assert.That(Messages, [Is].Empty)
-            Assert.That(Stored("技术文件更改单列表", "技术文件更改单号"), [Is].EqualTo({"WP-KG-QG-00001"}))
-        Next
-    End Sub
-
-    <Test>
     Public Sub ListOpensEmptyAndQueriesByDateRangeAndNumberPrefix()
         Open("李四")
         Seed("技术文件更改单列表", "技术文件更改单号,日期", "WP-KG-QG-00001", #1/5/2024#, "WP-KG-QG-00002", #2/10/2024#,

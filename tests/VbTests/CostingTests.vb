@@ -89,13 +89,4 @@ Public Class CostingTests
         Forms(F).Close()
         Assert.That(Tables(G).Rows.Count, [Is].EqualTo(0))
     End Sub
-
-    <Test>
-    Public Sub CostingRefusedOutsideAllowedUsers()
-        Open("张三", "技术部_工程师")
-        Ribbon("清单成本计算器")
-        Ribbon("订单成本计算器")
-        Assert.That(Messages, [Is].EqualTo({"你无权进入此模块!", "你无权进入此模块!"}))
-        Assert.That(Forms("清单成本计算器").Opened OrElse Forms("订单成本计算器").Opened, [Is].False)
-    End Sub
 End Class

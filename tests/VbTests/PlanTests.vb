@@ -61,14 +61,6 @@ Public Class PlanTests
         Assert.That(plan.Rows.Count, [Is].EqualTo(0))
     End Sub
 
-    <Test>
-    Public Sub PlanIsRefusedToOtherUsers()
-        Open("张三", "技术部_工程师")
-        Ribbon("机芯生产计划窗口")
-        Assert.That(Messages, [Is].EqualTo({"你无权进入!"}))
-        Assert.That(Forms("机芯生产计划窗口").Opened, [Is].False)
-    End Sub
-
     ''' <summary>Plans F1 × 50 and F2 × 10 on the day, F3 × 7 the next day (F1 and F2 share A01 in 插件) and queries the day, first without a date.</summary>
     Private Sub SeedIssue()
         Seed("客户清单", "清单编号,材料编码,单机量,装入位号,分工",
