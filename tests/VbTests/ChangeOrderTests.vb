@@ -1,16 +1,6 @@
 Public Class ChangeOrderTests
     Private Const Gen = "技术文件更改单生成器", View = "技术文件更改单查询窗口", List = "技术文件更改单列表显示窗口"
 
-    ''' <summary>The stored rows of a table, each as its columns' values joined by commas.</summary>
-    Private Function Stored(table As String, columns As String) As String()
-        Return Foxtable.Store.Table(table).Select("", "[_Identify]").
-            Select(Function(r) String.Join(",", columns.Split(","c).Select(Function(c) Convert.ToString(r(c))))).ToArray()
-    End Function
-
-    Private Function Shown(table As String, column As String) As String()
-        Return Tables(table).Rows.Select(Function(r) Convert.ToString(r(column))).ToArray()
-    End Function
-
     ''' <summary>Stores order 00001 by 张三 (when controlled, by reviewer 王五), locked as closing leaves it, with
     ''' one row, a row of order 00002 and a list row naming it; opens it from the list window.</summary>
     Private Sub OpenOrder(name As String, group As String, Optional controlled As Boolean = False)

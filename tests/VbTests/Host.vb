@@ -50,6 +50,17 @@ Public Module Host
         DataTables(table).Save()
     End Sub
 
+    ''' <summary>The stored rows of a table, each as its columns' values joined by commas.</summary>
+    Public Function Stored(table As String, columns As String) As String()
+        Return Foxtable.Store.Table(table).Select("", "[_Identify]").
+            Select(Function(r) String.Join(",", columns.Split(","c).Select(Function(c) Convert.ToString(r(c))))).ToArray()
+    End Function
+
+    ''' <summary>A table's rows as shown, by one column.</summary>
+    Public Function Shown(table As String, column As String) As String()
+        Return Tables(table).Rows.Select(Function(r) Convert.ToString(r(column))).ToArray()
+    End Function
+
     Public Sub Ribbon(caption As String)
         Project.MainWindow.Ribbon.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = caption).PerformClick()
     End Sub

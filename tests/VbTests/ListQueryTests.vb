@@ -1,15 +1,6 @@
 Public Class ListQueryTests
     Private Const Win = "清单列表显示窗口", FrontForm = "清单查询修改", BackForm = "后工序清单查询修改"
 
-    Private Function Stored(table As String, columns As String) As String()
-        Return Foxtable.Store.Table(table).Select("", "[_Identify]").
-            Select(Function(r) String.Join(",", columns.Split(","c).Select(Function(c) Convert.ToString(r(c))))).ToArray()
-    End Function
-
-    Private Function Shown(table As String, column As String) As String()
-        Return Tables(table).Rows.Select(Function(r) Convert.ToString(r(column))).ToArray()
-    End Function
-
     ''' <summary>The form, its list prefix and stored table, for the front (False) or back (True) list.</summary>
     Private Function Kind(back As Boolean) As (Form As String, P As String, Rows As String, Button As String, Desc As String, DescCol As String)
         Return If(back, (BackForm, "后工序", "客户后工序清单", "后工序清单", "机型描述", "机型描述"),
