@@ -376,8 +376,8 @@ Partial Public Module UserCode
             fill.ExcludeExistValue = False
             fill.Distinct = False
             fill.Fill()
-            ' Only rows carrying this list number receive this row's production quantity.
-            rows = GlobalProperties.DataTables("机芯车间发料表").Select("前工序清单编号 = '" & listRow("前工序清单编号") & "'")
+            ' Only the rows just filled for this row (no production quantity yet) receive its production quantity.
+            rows = GlobalProperties.DataTables("机芯车间发料表").Select("前工序清单编号 = '" & listRow("前工序清单编号") & "' And 生产数量 Is Null")
             For Each row In rows
                 row("生产数量") = listRow("生产数量")
                 ' Issue quantity is per-unit quantity times production quantity. For example, 2 ×

@@ -98,6 +98,21 @@ Public Class PlanTests
         Assert.That(Stored("机芯车间发料表").Length, [Is].EqualTo(0))
     End Sub
 
+    <Test>
+    Public Sub ListPlannedTwiceOnADayIssuesEachPlanRowsQuantity()
+        Open("张三")
+        Seed("客户清单", "清单编号,材料编码,单机量,装入位号,分工", "F1", "A01", 2, "R1", "插件")
+        Seed("机芯生产计划表", "生产日期,订单号,前工序清单编号,生产数量", Day, "O1", "F1", 50, Day, "O2", "F1", 20)
+        Ribbon("发料清单查询窗口")
+        Control("发料清单查询窗口", "生产日期").Value = Day
+        Click("发料清单查询窗口", "查询")
+        Click("发料清单查询窗口", "发料明细")
+        Assert.That(Shown("机芯车间发料表", "生产数量"), [Is].EquivalentTo({"50", "20"}))
+        Assert.That(Shown("机芯车间发料表", "发料数量"), [Is].EquivalentTo({"100", "40"}))
+        Click("发料清单查询窗口", "发料表")
+        Assert.That(Shown("机芯车间发料表", "发料数量"), [Is].EqualTo({"140"}))
+    End Sub
+
     Private Sub OpenOrder(user As String)
         Open(user)
         SeedLists()
