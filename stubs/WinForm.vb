@@ -9,6 +9,8 @@ Namespace Foxtable.WinForm
         Public ReadOnly Name As String
         Public ReadOnly BaseControl As WF.Control
         Protected refreshing As Boolean
+        ''' <summary>Undoes this control's ties to its table when its form closes.</summary>
+        Friend ReadOnly Releases As New List(Of Action)
         ''' <summary>Raised when the value changes, by the user or from the data.</summary>
         Public Event ValueChanged()
 
@@ -71,6 +73,7 @@ Namespace Foxtable.WinForm
                            End If
                        End Sub
             AddHandler table.Changed, show
+            Releases.Add(Sub() RemoveHandler table.Changed, show)
             AddHandler ValueChanged, Sub()
                                          If Not refreshing AndAlso table.Current IsNot Nothing AndAlso
                                             Not Equals(Convert.ToString(table.Current(column)), Convert.ToString(Value)) Then table.Current(column) = Value
@@ -120,6 +123,17 @@ Namespace Foxtable.WinForm
                 Dim items = CType(BaseControl, WF.ComboBox).Items
                 items.Clear()
                 If v <> "" Then items.AddRange(v.Split("|"c))
+            End Set
+        End Property
+
+        ''' <summary>Cleared by the code, the combo drops its choice too, so any item can be chosen again.</summary>
+        Public Overrides Property Value As Object
+            Get
+                Return MyBase.Value
+            End Get
+            Set(v As Object)
+                If v Is Nothing Then CType(BaseControl, WF.ComboBox).SelectedIndex = -1
+                MyBase.Value = v
             End Set
         End Property
     End Class
@@ -269,6 +283,10 @@ Namespace Foxtable.WinForm
                            syncing = False
                        End Sub
             AddHandler table.Changed, show
+            Releases.Add(Sub()
+                             RemoveHandler table.Changed, show
+                             g.DataSource = Nothing
+                         End Sub)
             AddHandler g.DataBindingComplete, Sub() show()
             AddHandler g.CurrentCellChanged, Sub()
                                                  If Not syncing AndAlso g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.RowIndex <> table.Position Then
@@ -348,7 +366,14 @@ Namespace Foxtable.WinForm
             If events.ContainsKey("BeforeClose") Then AddHandler BaseForm.FormClosing, Sub() Project.Call(events("BeforeClose"), New FormEventArgs(Me))
             AddHandler BaseForm.FormClosed, Sub()
                                                 BaseForm = Nothing
-                                                If events.ContainsKey("AfterClose") Then Project.Call(events("AfterClose"), New FormEventArgs(Me))
+                                                Try
+                                                    If events.ContainsKey("AfterClose") Then Project.Call(events("AfterClose"), New FormEventArgs(Me))
+                                                Finally
+                                                    ' A closed form's controls let go of their tables.
+                                                    For Each c In items.Values
+                                                        For Each release In c.Releases : release() : Next
+                                                    Next
+                                                End Try
                                             End Sub
             BaseForm.Show()
             If events.ContainsKey("AfterLoad") Then Project.Call(events("AfterLoad"), New FormEventArgs(Me))

@@ -59,6 +59,8 @@ Public Class CostingTests
         Assert.That(Shown(F, G, "金额"), [Is].EqualTo({2.5, 12.0, 14.5}))
         Control(F, "单选前工序清单").Checked = True
         Assert.That({Control(F, "后工序清单编号").Value, Control(F, "后工序清单编号").Enabled, Control(F, "前工序清单编号").Enabled}, [Is].EqualTo(New Object() {Nothing, False, True}))
+        Choose(F, "前工序清单编号", "F1")
+        Assert.That(Control(F, "前工序清单编号").Value, [Is].EqualTo("F1"))
     End Sub
 
     <Test>

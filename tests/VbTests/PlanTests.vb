@@ -57,6 +57,8 @@ Public Class PlanTests
 
         Ribbon("机芯生产计划窗口")
         Control("机芯生产计划窗口", "生产日期").Value = Day
+        Click("机芯生产计划窗口", "删除")
+        Assert.That(CType(Control("机芯生产计划窗口", "机芯生产计划表").BaseControl, DataGridView).Rows.Count, [Is].EqualTo(0))
         Control("机芯生产计划窗口", "生产日期").Value = Nothing
         Assert.That(plan.Rows.Count, [Is].EqualTo(0))
     End Sub
