@@ -82,7 +82,8 @@ Namespace Foxtable
                                        End Sub
             AddHandler table.BaseTable.ColumnChanging, Sub(s, e)
                                                            If Not replaying AndAlso e.Row.RowState <> DataRowState.Detached AndAlso Not e.Column.ColumnName.StartsWith("_") Then
-                                                               undoStack.Push({e.Row, e.Column.ColumnName, e.Row(e.Column), e.ProposedValue})
+                                                               ' The args are kept: a later handler may still change the value that redo writes.
+                                                               undoStack.Push({e.Row, e.Column.ColumnName, e.Row(e.Column), e})
                                                                redoStack.Clear()
                                                            End If
                                                        End Sub
@@ -214,7 +215,7 @@ Namespace Foxtable
             Dim edit = from.Pop()
             Dim row = CType(edit(0), System.Data.DataRow)
             replaying = True
-            If row.RowState <> DataRowState.Deleted AndAlso row.RowState <> DataRowState.Detached Then row(CStr(edit(1))) = If(undo, edit(2), edit(3))
+            If row.RowState <> DataRowState.Deleted AndAlso row.RowState <> DataRowState.Detached Then row(CStr(edit(1))) = If(undo, edit(2), CType(edit(3), DataColumnChangeEventArgs).ProposedValue)
             replaying = False
             Dim target = If(undo, redoStack, undoStack)
             target.Push(edit)

@@ -255,7 +255,8 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        ''' <param name="addRows">True for a form's own table: the user adds rows below the last while it is editable.</param>
+        ''' <param name="addRows">True for a form's own table: while it is editable and the grid has the focus, a blank
+        ''' line stands below the last row, and what is typed into it is a new row of the table.</param>
         Public Sub New(name As String, table As Table, Optional addRows As Boolean = False)
             MyBase.New(name, New WF.DataGridView With {.Width = 760, .Height = 260, .AllowUserToAddRows = False})
             Me.Table = table
@@ -266,8 +267,6 @@ Namespace Foxtable.WinForm
                            If syncing Then Return
                            syncing = True
                            g.ReadOnly = Not table.AllowEdit OrElse readOnlyState = BooleanEnum.True
-                           ' The new-row line only below shown rows: alone, it would become current and add a row itself.
-                           g.AllowUserToAddRows = addRows AndAlso Not g.ReadOnly AndAlso table.View.Count > 0 AndAlso g.Rows.Count > 0
                            For Each c As WF.DataGridViewColumn In g.Columns
                                c.Visible = Not c.Name.StartsWith("_") AndAlso Not table.Hidden.Contains(c.Name)
                            Next
@@ -299,6 +298,32 @@ Namespace Foxtable.WinForm
                                             e.Cancel = e.RowIndex < table.View.Count AndAlso True.Equals(table.View(e.RowIndex)("_Locked"))
                                         End Sub
             AddHandler g.DataError, Sub(s, e) e.Cancel = True
+            ' As in the host, a cell the user empties is null (Mono's grid writes "").
+            AddHandler table.DataTable.BaseTable.ColumnChanging, Sub(s, e)
+                                                                     If g.IsCurrentCellInEditMode AndAlso "".Equals(e.ProposedValue) Then e.ProposedValue = DBNull.Value
+                                                                 End Sub
+            ' The blank line is a real row (Mono's own new-row line loses what is typed into it), added
+            ' when the grid takes the focus and removed, while still blank, when it loses it.
+            If Not addRows Then Return
+            Dim blank As System.Data.DataRow = Nothing
+            Dim isBlank = Function() blank IsNot Nothing AndAlso blank.RowState = System.Data.DataRowState.Added AndAlso
+                              blank.Table.Columns.Cast(Of System.Data.DataColumn)().All(Function(c) c.Expression <> "" OrElse c.ColumnName.StartsWith("_") OrElse IsDBNull(blank(c)))
+            Dim line = Sub(focused As Boolean)
+                           If focused AndAlso Not g.ReadOnly Then
+                               If Not isBlank() Then blank = table.DataTable.AddNew().BaseRow
+                           ElseIf isBlank() Then
+                               blank.Table.Rows.Remove(blank)
+                           End If
+                       End Sub
+            Dim later = Sub() If g.IsHandleCreated Then g.BeginInvoke(Sub() line(g.ContainsFocus))
+            AddHandler g.Enter, Sub() later()
+            AddHandler g.Leave, Sub()
+                                    If g.IsCurrentCellInEditMode Then g.EndEdit()
+                                    line(False)
+                                End Sub
+            AddHandler g.ReadOnlyChanged, Sub() later()
+            AddHandler table.DataTable.Reloaded, Sub() later()
+            AddHandler table.DataTable.BaseTable.ColumnChanged, Sub(s, e) If e.Row Is blank Then later()
         End Sub
     End Class
 

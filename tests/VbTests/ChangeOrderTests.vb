@@ -84,8 +84,8 @@ Public Class ChangeOrderTests
         Assert.That(Tables(View & "_Table1").AllowEdit, [Is].True)
         Assert.That(Control(View, "受控标志").Visible, [Is].False)
         Dim grid = Control(View, "Table1")
-        TypeCell(grid, 1, "材料编码", "C03")
-        TypeCell(grid, 2, "材料名称", "无编码")
+        UserTypes(grid, 1, "材料编码", "type C03", "key Return")
+        UserTypes(grid, 2, "材料名称", "type none", "key Return")
         Control(View, "技术要求").Value = "加固"
         Forms(View).Close()
         Assert.That(Stored("技术文件更改", "更改单号,功能,材料编码"), [Is].EqualTo(

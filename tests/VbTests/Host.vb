@@ -69,20 +69,53 @@ Public Module Host
         Return Forms(form).Controls(name)
     End Function
 
+    ''' <summary>Clicks a button as a user does: it takes the focus first.</summary>
     Public Sub Click(form As String, name As String)
-        CType(Control(form, name).BaseControl, System.Windows.Forms.Button).PerformClick()
+        Dim b = CType(Control(form, name).BaseControl, System.Windows.Forms.Button)
+        b.Focus()
+        b.PerformClick()
     End Sub
 End Module
 
 Public Module Typing
-    ''' <summary>Types a value into a grid cell, as a user does, and leaves the row.</summary>
+    ''' <summary>Types a value into a grid cell, as a user does, and leaves the row; a form's own grid,
+    ''' once it has the focus, shows the blank line below its last row.</summary>
     Public Sub TypeCell(grid As Object, row As Integer, column As String, value As Object)
         Dim g = CType(grid.BaseControl, DataGridView)
+        g.Focus()
+        Application.DoEvents()
         g.CurrentCell = g.Rows(row).Cells(column)
         g.BeginEdit(True)
         g.EditingControl.Text = value
         g.EndEdit()
         g.BindingContext(g.DataSource).EndCurrentEdit()
+    End Sub
+
+    ''' <summary>As a user of the started program: clicks a grid's cell, then sends each xdotool command
+    ''' (e.g. "type C03", "key Return") to the screen with the message loop running.</summary>
+    Public Sub UserTypes(grid As Object, row As Integer, column As String, ParamArray commands As String())
+        Dim g = CType(grid.BaseControl, DataGridView)
+        g.Focus()
+        Xdotool("sleep 0.1")
+        Dim cell = g.GetCellDisplayRectangle(g.Columns(column).Index, row, False)
+        Dim point = g.PointToScreen(New Drawing.Point(cell.X + 5, cell.Y + 5))
+        Xdotool($"mousemove {point.X} {point.Y} click 1")
+        For Each keys In commands : Xdotool(keys) : Next
+    End Sub
+
+    ''' <summary>Runs the message loop, as the started program does, until xdotool has sent its input and a
+    ''' few idle ticks have passed.</summary>
+    Private Sub Xdotool(command As String)
+        Dim p = Diagnostics.Process.Start("xdotool", command)
+        Dim context As New ApplicationContext
+        Dim idle = 0
+        Dim ticks As New Timer With {.Interval = 20}
+        AddHandler ticks.Tick, Sub()
+                                   If p.HasExited Then idle += 1
+                                   If idle > 10 Then ticks.Stop() : context.ExitThread()
+                               End Sub
+        ticks.Start()
+        Application.Run(context)
     End Sub
 
     ''' <summary>Raises a control's event through its protected On... method, as Windows Forms does.</summary>

@@ -170,13 +170,16 @@ Public Class ListQueryTests
                 Assert.That(Tables("清单列表").Current.Locked, [Is].EqualTo(controlled))
                 If Not controlled Then
                     Dim grid = Control(k.Form, "Table1")
-                    TypeCell(grid, 1, "材料编码", "C03")
-                    TypeCell(grid, 2, "材料名称", "无编码")
+                    ' Typed on the blank line below the last row; then the first row's code is emptied.
+                    UserTypes(grid, 1, "材料编码", "type C03", "key Return")
+                    UserTypes(grid, 2, "材料名称", "type none", "key Return")
+                    UserTypes(grid, 0, "材料编码", "key F2 ctrl+a BackSpace Return")
+                    Assert.That(Shown(k.Form & "_Table1", "材料名称"), [Is].EqualTo({"", "", "none", ""}))
                 End If
                 Control(k.Form, k.Desc).Value = "改"
                 Forms(k.Form).Close()
-                Assert.That(Stored(k.Rows, "清单编号,材料编码"), [Is].EqualTo({"L1,A01", "L2,Z09", "L1,C03"}.Take(If(controlled, 2, 3))))
-                If Not back Then Assert.That(Stored("客户清单", "功能"), [Is].EqualTo({"", "", "总清单"}.Take(If(controlled, 2, 3))))
+                Assert.That(Stored(k.Rows, "清单编号,材料编码"), [Is].EqualTo(If(controlled, {"L1,A01", "L2,Z09"}, {"L2,Z09", "L1,C03"})))
+                If Not back Then Assert.That(Stored("客户清单", "功能"), [Is].EqualTo(If(controlled, {"", ""}, {"", "总清单"})))
                 Assert.That(Stored("清单列表", k.DescCol & ",_Locked"), [Is].EqualTo({If(controlled, ",True", "改,True")}))
             Next
         Next
