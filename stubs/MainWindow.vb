@@ -148,12 +148,17 @@ Namespace Foxtable
                 Status(2).Text = CurrentTable.Name & ": " & CurrentTable.View.Count & " 行"
                 Vars.Var("SysUpdatePrintInfo") = False
             End If
+            ' The sum follows the new table's selection.
+            If CurrentTable IsNot Nothing Then SelectionChanged(CurrentTable, CurrentGrid)
         End Sub
 
         ''' <summary>Gives the table its selected range, raises AfterSelRangeChange, shows the sum it asks for.</summary>
         Private Sub SelectionChanged(t As Table, g As WF.DataGridView)
             Dim cells = g.SelectedCells.Cast(Of WF.DataGridViewCell)().ToList()
-            If cells.Count = 0 Then Return
+            If cells.Count = 0 Then
+                If t Is CurrentTable Then Status(1).Text = ""
+                Return
+            End If
             Dim index = Function(c As WF.DataGridViewCell) t.Cols.FindIndex(Function(col) col.Name = g.Columns(c.ColumnIndex).Name)
             t.TopRow = cells.Min(Function(c) c.RowIndex) : t.BottomRow = cells.Max(Function(c) c.RowIndex)
             t.LeftCol = cells.Min(index) : t.RightCol = cells.Max(index)
@@ -172,6 +177,13 @@ Namespace Foxtable
             End Get
         End Property
 
+        ''' <summary>False on a table with no current cell (an empty one): a command with nothing to act on does nothing.</summary>
+        Private Shared ReadOnly Property HasCell As Boolean
+            Get
+                Return Grid.CurrentCell IsNot Nothing AndAlso CurrentTable.Current IsNot Nothing
+            End Get
+        End Property
+
         Private Shared ReadOnly Property ColumnName As String
             Get
                 Return Grid.Columns(Grid.CurrentCell.ColumnIndex).Name
@@ -184,6 +196,7 @@ Namespace Foxtable
             End Sub
 
             Public Shared Sub Insert()
+                If Not HasCell Then Return
                 Dim t = CurrentTable
                 Dim r = t.DataTable.BaseTable.NewRow()
                 t.DataTable.BaseTable.Rows.InsertAt(r, Math.Max(0, t.DataTable.BaseTable.Rows.IndexOf(t.Current.BaseRow)))
@@ -191,6 +204,7 @@ Namespace Foxtable
             End Sub
 
             Public Shared Sub Delete()
+                If Not HasCell Then Return
                 Dim t = CurrentTable, position = t.Position
                 t.Current.Delete()
                 t.Position = position ' the next row becomes current (Mono's grid moves one row too far)
@@ -230,6 +244,7 @@ Namespace Foxtable
             End Sub
 
             Private Shared Sub Move(offset As Integer)
+                If Not HasCell Then Return
                 Dim c = Grid.Columns(ColumnName)
                 Dim visible = Grid.Columns.Cast(Of WF.DataGridViewColumn)().Where(Function(x) x.Visible).OrderBy(Function(x) x.DisplayIndex).ToList()
                 Dim i = visible.IndexOf(c) + offset
@@ -249,6 +264,7 @@ Namespace Foxtable
             End Sub
 
             Public Shared Sub Hide()
+                If Not HasCell Then Return
                 CurrentTable.Cols(ColumnName).Visible = False
             End Sub
 
@@ -258,6 +274,7 @@ Namespace Foxtable
             End Sub
 
             Public Shared Sub Freeze()
+                If Not HasCell Then Return
                 Grid.Columns(ColumnName).Frozen = True
             End Sub
 
@@ -266,6 +283,7 @@ Namespace Foxtable
             End Sub
 
             Public Shared Sub Width()
+                If Not HasCell Then Return
                 Dim w = Interaction.InputBox("列宽:", "列宽", Grid.Columns(ColumnName).Width.ToString())
                 If IsNumeric(w) Then Grid.Columns(ColumnName).Width = CInt(w)
             End Sub
@@ -281,17 +299,27 @@ Namespace Foxtable
             End Sub
 
             Public Shared Sub Copy()
+                If Not HasCell Then Return
                 Dim text = Convert.ToString(CurrentTable.Current(ColumnName))
                 If text = "" Then WF.Clipboard.Clear() Else WF.Clipboard.SetText(text)
             End Sub
 
             Public Shared Sub Cut()
+                If Not HasCell Then Return
                 Copy()
                 CurrentTable.Current(ColumnName) = Nothing
             End Sub
 
+            ''' <summary>A cell that cannot take the text refuses it, without an error and without an undo step.</summary>
             Public Shared Sub Paste()
-                CurrentTable.Current(ColumnName) = WF.Clipboard.GetText()
+                If Not HasCell Then Return
+                Dim text = WF.Clipboard.GetText()
+                Try
+                    If text <> "" Then Convert.ChangeType(text, CurrentTable.DataTable.BaseTable.Columns(ColumnName).DataType)
+                Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+                    Return
+                End Try
+                CurrentTable.Current(ColumnName) = text
             End Sub
         End Class
 
@@ -310,6 +338,7 @@ Namespace Foxtable
 
             ''' <summary>Sorts on the current column, or unsorts; the cell stays in that column.</summary>
             Private Shared Sub By(order As String)
+                If Not HasCell Then Return
                 Dim name = ColumnName
                 CurrentTable.Sort = If(order = "", "", "[" & name & "]" & order)
                 If CurrentTable.Position >= 0 Then Grid.CurrentCell = Grid.Rows(CurrentTable.Position).Cells(name)

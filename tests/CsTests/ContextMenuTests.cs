@@ -78,6 +78,33 @@ public class ContextMenuTests
     }
 
     [Test]
+    public void CommandsOnAnEmptyTableDoNothing()
+    {
+        Host.Open("开发者");
+        Host.Tab("物料");
+        foreach (var c in new[] { "插入行", "插入行2", "删除行", "删除行2", "左移列", "右移列", "左移列2", "右移列2", "升序", "降序", "升序2", "降序2",
+                                  "取消排序", "隐藏列", "隐藏列2", "冻结列", "列宽", "剪切", "复制", "粘贴" })
+            Host.Context(c);
+        Assert.That(Codes(), Is.Empty);
+        Assert.That(Host.Messages, Is.Empty);
+    }
+
+    [Test]
+    public void TextPastedIntoANumberCellIsRefusedWithoutAnUndoStep()
+    {
+        var g = Rows("A");
+        Host.TypeCell(g, 0, "名称", "后壳(黑)");
+        Host.TypeCell(g, 0, "采购单价", "2");
+        g.CurrentCell = g.Rows[0].Cells["名称"];
+        Host.Context("复制");
+        g.CurrentCell = g.Rows[0].Cells["采购单价"];
+        Host.Context("粘贴");
+        Assert.That(GlobalProperties.Tables["物料"].Current["采购单价"], Is.EqualTo(2.0));
+        GlobalProperties.QAT.Items["Undo"].PerformClick();
+        Assert.That(GlobalProperties.Tables["物料"].Current["采购单价"], Is.Null);
+    }
+
+    [Test]
     public void SortAndClipboard()
     {
         var g = Rows("B", "A", "C");

@@ -35,6 +35,11 @@ public class StatusBarTests
         Assert.That(status[1].Text, Is.EqualTo("合计: 6"));
         Select(g, 1, "单价");
         Assert.That(status[1].Text, Is.Empty);
+        Select(g, 0, "单价");
+        Host.Tab("物料");
+        Assert.That(status[1].Text, Is.Empty);
+        Host.Tab("清单成本计算临时表");
+        Assert.That(status[1].Text, Is.EqualTo("合计: 8"));
     }
 
     [Test]
