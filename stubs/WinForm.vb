@@ -299,9 +299,11 @@ Namespace Foxtable.WinForm
                                         End Sub
             AddHandler g.DataError, Sub(s, e) e.Cancel = True
             ' As in the host, a cell the user empties is null (Mono's grid writes "").
-            AddHandler table.DataTable.BaseTable.ColumnChanging, Sub(s, e)
-                                                                     If g.IsCurrentCellInEditMode AndAlso "".Equals(e.ProposedValue) Then e.ProposedValue = DBNull.Value
-                                                                 End Sub
+            Dim emptied As System.Data.DataColumnChangeEventHandler = Sub(s, e)
+                                                                           If g.IsCurrentCellInEditMode AndAlso "".Equals(e.ProposedValue) Then e.ProposedValue = DBNull.Value
+                                                                       End Sub
+            AddHandler table.DataTable.BaseTable.ColumnChanging, emptied
+            Releases.Add(Sub() RemoveHandler table.DataTable.BaseTable.ColumnChanging, emptied)
             ' The blank line is a real row (Mono's own new-row line loses what is typed into it), added
             ' when the grid takes the focus and removed, while still blank, when it loses it.
             If Not addRows Then Return
