@@ -143,8 +143,19 @@ Namespace Foxtable.WinForm
 
         Public Sub New(name As String)
             MyBase.New(name, New WF.DateTimePicker With {.ShowCheckBox = True, .Checked = False, .Format = WF.DateTimePickerFormat.Short})
-            AddHandler CType(BaseControl, WF.DateTimePicker).ValueChanged, Sub() OnValueChanged()
+            Dim p = CType(BaseControl, WF.DateTimePicker)
+            AddHandler p.ValueChanged, Sub()
+                                           wasChecked = p.Checked
+                                           OnValueChanged()
+                                       End Sub
+            ' Mono raises nothing when the user ticks or unticks the box.
+            AddHandler p.MouseUp, Sub()
+                                      If p.Checked = wasChecked Then Return
+                                      wasChecked = p.Checked
+                                      OnValueChanged()
+                                  End Sub
         End Sub
+        Private wasChecked As Boolean
 
         ''' <summary>The date without time, or Nothing while the box is unticked.</summary>
         Public Overrides Property Value As Object
@@ -161,6 +172,7 @@ Namespace Foxtable.WinForm
                     p.Checked = True
                     p.Value = CDate(v)
                 End If
+                wasChecked = p.Checked
             End Set
         End Property
     End Class

@@ -98,9 +98,14 @@ Public Module Typing
         g.Focus()
         Xdotool("sleep 0.1")
         Dim cell = g.GetCellDisplayRectangle(g.Columns(column).Index, row, False)
-        Dim point = g.PointToScreen(New Drawing.Point(cell.X + 5, cell.Y + 5))
-        Xdotool($"mousemove {point.X} {point.Y} click 1")
+        UserClicks(grid, cell.X + 5, cell.Y + 5)
         For Each keys In commands : Xdotool(keys) : Next
+    End Sub
+
+    ''' <summary>As a user of the started program: clicks a control at a point of its own.</summary>
+    Public Sub UserClicks(control As Object, x As Integer, y As Integer)
+        Dim point = CType(control.BaseControl, Control).PointToScreen(New Drawing.Point(x, y))
+        Xdotool($"mousemove {point.X} {point.Y} click 1")
     End Sub
 
     ''' <summary>Runs the message loop, as the started program does, until xdotool has sent its input and a

@@ -63,6 +63,18 @@ Public Class PlanTests
         Assert.That(plan.Rows.Count, [Is].EqualTo(0))
     End Sub
 
+    <Test>
+    Public Sub TickingAndUntickingTheDateLoadsAndClearsThePlan()
+        Open("张小明")
+        Seed("机芯生产计划表", "生产日期,订单号", Date.Today, "O1")
+        Ribbon("机芯生产计划窗口")
+        Dim box = Control("机芯生产计划窗口", "生产日期")
+        UserClicks(box, 10, box.BaseControl.Height \ 2)
+        Assert.That(Shown("机芯生产计划表", "订单号"), [Is].EqualTo({"O1"}))
+        UserClicks(box, 10, box.BaseControl.Height \ 2)
+        Assert.That(Shown("机芯生产计划表", "订单号"), [Is].Empty)
+    End Sub
+
     ''' <summary>Plans F1 × 50 and F2 × 10 on the day, F3 × 7 the next day (F1 and F2 share A01 in 插件) and queries the day, first without a date.</summary>
     Private Sub SeedIssue()
         Seed("客户清单", "清单编号,材料编码,单机量,装入位号,分工",
