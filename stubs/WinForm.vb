@@ -335,8 +335,6 @@ Namespace Foxtable.WinForm
                                     If g.IsCurrentCellInEditMode Then g.EndEdit()
                                     line(False)
                                 End Sub
-            AddHandler g.ReadOnlyChanged, Sub() later()
-            AddHandler table.DataTable.Reloaded, Sub() later()
             AddHandler table.DataTable.BaseTable.ColumnChanged, Sub(s, e) If e.Row Is blank Then later()
         End Sub
     End Class
@@ -405,14 +403,11 @@ Namespace Foxtable.WinForm
             If events.ContainsKey("BeforeClose") Then AddHandler BaseForm.FormClosing, Sub() Project.Call(events("BeforeClose"), New FormEventArgs(Me))
             AddHandler BaseForm.FormClosed, Sub()
                                                 BaseForm = Nothing
-                                                Try
-                                                    If events.ContainsKey("AfterClose") Then Project.Call(events("AfterClose"), New FormEventArgs(Me))
-                                                Finally
-                                                    ' A closed form's controls let go of their tables.
-                                                    For Each c In items.Values
-                                                        For Each release In c.Releases : release() : Next
-                                                    Next
-                                                End Try
+                                                If events.ContainsKey("AfterClose") Then Project.Call(events("AfterClose"), New FormEventArgs(Me))
+                                                ' A closed form's controls let go of their tables.
+                                                For Each c In items.Values
+                                                    For Each release In c.Releases : release() : Next
+                                                Next
                                             End Sub
             BaseForm.Show()
             If events.ContainsKey("AfterLoad") Then Project.Call(events("AfterLoad"), New FormEventArgs(Me))
