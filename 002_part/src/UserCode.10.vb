@@ -19,7 +19,8 @@ Public Sub Click_47486b49(ByVal e As Foxtable.ControlEventArgs)
 			Sheet(I+1, J).Value = Tb.Rows(I)(J)
 		Next
 	Next
-	' Writes to a fixed path, so the folder c:\reports must already exist.
+	' Writes to a fixed path; the folder c:\reports is created when missing.
+	IO.Directory.CreateDirectory(IO.Path.GetDirectoryName("c:\reports\后工序.xls"))
 	book.Save("c:\reports\后工序.xls")
 	Process = new Process
 	Process.File = "c:\reports\后工序.xls"

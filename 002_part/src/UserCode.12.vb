@@ -387,6 +387,7 @@ Partial Module UserCode
         Next
         '保存
 
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName("c:\reports\前工序.xls"))
         book.Save("c:\reports\前工序.xls")
         ' Opens the saved file with whatever program Windows has for .xls.
         Dim proc As New Process

@@ -81,29 +81,29 @@ Partial Public Module UserCode
 			If rows1.Count > 0 Then
 				For Each row0 In rows1
 					Dim a As Integer = 0
-					For i0 As Integer = 0 To row0("装入位号").split(" ").length - 1
-						Output.Show(row0("装入位号").split(" ")(i0))
-						' Matching uses a substring of the position text and takes the first hit
-						' in table order, so like '*R1*' hits any row whose positions contain R1,
-						' R10 included. Only rows with a positive quantity are searched, so swap
-						' rows never target each other.
-						Dim row1 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row0("装入位号").split(" ")(i0) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row0("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i0 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i0))
+						' Matching takes the position as a whole word of the position text and
+						' the first hit in table order, so R1 does not hit a row listing only
+						' R10. Only rows with a positive quantity are searched, so swap rows
+						' never target each other.
+						Dim row1 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i0) & " *' or ' ' + 装入位号 like '* " & positions(i0) & "') and 单机量 > 0 ", "", 0)
 
 						If row1 IsNot Nothing Then
-							' Replace removes every occurrence of the position text in the target
-							' row, and Trim only strips the ends. Removing R2 from "R1 R2 R3"
-							' leaves "R1  R3" with two spaces inside.
-							row1("装入位号") = row1("装入位号").Replace(row0("装入位号").split(" ")(i0), "").trim
+							' Replace removes the position as a whole word from the target row.
+							' Removing R2 from "R1 R2 R3" leaves "R1 R3".
+							row1("装入位号") = (" " & row1("装入位号") & " ").Replace(" " & positions(i0) & " ", " ").trim
 							' The flag makes a swap row's quantity count once, not once per
 							' position. Example: a row with 单机量 -1 and positions "C5 C6" subtracts
 							' 1 from the row found for C5 and only strips C6 from the row found
-							' for it. The flag is set even when nothing matched, so if the first
-							' position finds no row, no quantity is subtracted for that swap row.
+							' for it. The flag is set only once a row matched, so the quantity goes
+							' to the first position that finds a row.
 							If a = 0 Then
 								row1("单机量") += row0("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -160,17 +160,18 @@ Partial Public Module UserCode
 			If rows21.Count > 0 Then
 				For Each row20 In rows21
 					Dim a As Integer = 0
-					For i20 As Integer = 0 To row20("装入位号").split(" ").length - 1
-						Output.Show(row20("装入位号").split(" ")(i20))
-						Dim row21 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row20("装入位号").split(" ")(i20) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row20("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i20 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i20))
+						Dim row21 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i20) & " *' or ' ' + 装入位号 like '* " & positions(i20) & "') and 单机量 > 0 ", "", 0)
 
 						If row21 IsNot Nothing Then
-							row21("装入位号") = row21("装入位号").Replace(row20("装入位号").split(" ")(i20), "").trim
+							row21("装入位号") = (" " & row21("装入位号") & " ").Replace(" " & positions(i20) & " ", " ").trim
 							If a = 0 Then
 								row21("单机量") += row20("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -218,17 +219,18 @@ Partial Public Module UserCode
 			If rows4.Count > 0 Then
 				For Each row4 In rows4
 					Dim a As Integer = 0
-					For i4 As Integer = 0 To row4("装入位号").split(" ").length - 1
-						Output.Show(row4("装入位号").split(" ")(i4))
-						Dim row5 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row4("装入位号").split(" ")(i4) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row4("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i4 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i4))
+						Dim row5 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i4) & " *' or ' ' + 装入位号 like '* " & positions(i4) & "') and 单机量 > 0 ", "", 0)
 
 						If row5 IsNot Nothing Then
-							row5("装入位号") = row5("装入位号").Replace(row4("装入位号").split(" ")(i4), "").trim
+							row5("装入位号") = (" " & row5("装入位号") & " ").Replace(" " & positions(i4) & " ", " ").trim
 							If a = 0 Then
 								row5("单机量") += row4("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -275,17 +277,18 @@ Partial Public Module UserCode
 			If rows7.Count > 0 Then
 				For Each row8 In rows7
 					Dim a As Integer = 0
-					For i5 As Integer = 0 To row8("装入位号").split(" ").length - 1
-						Output.Show(row8("装入位号").split(" ")(i5))
-						Dim row9 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row8("装入位号").split(" ")(i5) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row8("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i5 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i5))
+						Dim row9 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i5) & " *' or ' ' + 装入位号 like '* " & positions(i5) & "') and 单机量 > 0 ", "", 0)
 
 						If row9 IsNot Nothing Then
-							row9("装入位号") = row9("装入位号").Replace(row8("装入位号").split(" ")(i5), "").trim
+							row9("装入位号") = (" " & row9("装入位号") & " ").Replace(" " & positions(i5) & " ", " ").trim
 							If a = 0 Then
 								row9("单机量") += row8("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -332,17 +335,18 @@ Partial Public Module UserCode
 			If rows11.Count > 0 Then
 				For Each row12 In rows11
 					Dim a As Integer = 0
-					For i6 As Integer = 0 To row12("装入位号").split(" ").length - 1
-						Output.Show(row12("装入位号").split(" ")(i6))
-						Dim row13 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row12("装入位号").split(" ")(i6) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row12("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i6 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i6))
+						Dim row13 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i6) & " *' or ' ' + 装入位号 like '* " & positions(i6) & "') and 单机量 > 0 ", "", 0)
 
 						If row13 IsNot Nothing Then
-							row13("装入位号") = row13("装入位号").Replace(row12("装入位号").split(" ")(i6), "").trim
+							row13("装入位号") = (" " & row13("装入位号") & " ").Replace(" " & positions(i6) & " ", " ").trim
 							If a = 0 Then
 								row13("单机量") += row12("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -389,17 +393,18 @@ Partial Public Module UserCode
 			If rows13.Count > 0 Then
 				For Each row16 In rows13
 					Dim a As Integer = 0
-					For i7 As Integer = 0 To row16("装入位号").split(" ").length - 1
-						Output.Show(row16("装入位号").split(" ")(i7))
-						Dim row17 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row16("装入位号").split(" ")(i7) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row16("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i7 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i7))
+						Dim row17 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i7) & " *' or ' ' + 装入位号 like '* " & positions(i7) & "') and 单机量 > 0 ", "", 0)
 
 						If row17 IsNot Nothing Then
-							row17("装入位号") = row17("装入位号").Replace(row16("装入位号").split(" ")(i7), "").trim
+							row17("装入位号") = (" " & row17("装入位号") & " ").Replace(" " & positions(i7) & " ", " ").trim
 							If a = 0 Then
 								row17("单机量") += row16("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -446,17 +451,18 @@ Partial Public Module UserCode
 			If rows15.Count > 0 Then
 				For Each row20 In rows15
 					Dim a As Integer = 0
-					For i8 As Integer = 0 To row20("装入位号").split(" ").length - 1
-						Output.Show(row20("装入位号").split(" ")(i8))
-						Dim row21 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row20("装入位号").split(" ")(i8) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row20("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i8 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i8))
+						Dim row21 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i8) & " *' or ' ' + 装入位号 like '* " & positions(i8) & "') and 单机量 > 0 ", "", 0)
 
 						If row21 IsNot Nothing Then
-							row21("装入位号") = row21("装入位号").Replace(row20("装入位号").split(" ")(i8), "").trim
+							row21("装入位号") = (" " & row21("装入位号") & " ").Replace(" " & positions(i8) & " ", " ").trim
 							If a = 0 Then
 								row21("单机量") += row20("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -503,17 +509,18 @@ Partial Public Module UserCode
 			If rows17.Count > 0 Then
 				For Each row24 In rows17
 					Dim a As Integer = 0
-					For i9 As Integer = 0 To row24("装入位号").split(" ").length - 1
-						Output.Show(row24("装入位号").split(" ")(i9))
-						Dim row25 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row24("装入位号").split(" ")(i9) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row24("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i9 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i9))
+						Dim row25 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i9) & " *' or ' ' + 装入位号 like '* " & positions(i9) & "') and 单机量 > 0 ", "", 0)
 
 						If row25 IsNot Nothing Then
-							row25("装入位号") = row25("装入位号").Replace(row24("装入位号").split(" ")(i9), "").trim
+							row25("装入位号") = (" " & row25("装入位号") & " ").Replace(" " & positions(i9) & " ", " ").trim
 							If a = 0 Then
 								row25("单机量") += row24("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -560,17 +567,18 @@ Partial Public Module UserCode
 			If rows19.Count > 0 Then
 				For Each row28 In rows19
 					Dim a As Integer = 0
-					For i10 As Integer = 0 To row28("装入位号").split(" ").length - 1
-						Output.Show(row28("装入位号").split(" ")(i10))
-						Dim row29 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row28("装入位号").split(" ")(i10) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row28("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i10 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i10))
+						Dim row29 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i10) & " *' or ' ' + 装入位号 like '* " & positions(i10) & "') and 单机量 > 0 ", "", 0)
 
 						If row29 IsNot Nothing Then
-							row29("装入位号") = row29("装入位号").Replace(row28("装入位号").split(" ")(i10), "").trim
+							row29("装入位号") = (" " & row29("装入位号") & " ").Replace(" " & positions(i10) & " ", " ").trim
 							If a = 0 Then
 								row29("单机量") += row28("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -617,17 +625,18 @@ Partial Public Module UserCode
 			If rows21.Count > 0 Then
 				For Each row32 In rows21
 					Dim a As Integer = 0
-					For i11 As Integer = 0 To row32("装入位号").split(" ").length - 1
-						Output.Show(row32("装入位号").split(" ")(i11))
-						Dim row33 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row32("装入位号").split(" ")(i11) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row32("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i11 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i11))
+						Dim row33 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i11) & " *' or ' ' + 装入位号 like '* " & positions(i11) & "') and 单机量 > 0 ", "", 0)
 
 						If row33 IsNot Nothing Then
-							row33("装入位号") = row33("装入位号").Replace(row32("装入位号").split(" ")(i11), "").trim
+							row33("装入位号") = (" " & row33("装入位号") & " ").Replace(" " & positions(i11) & " ", " ").trim
 							If a = 0 Then
 								row33("单机量") += row32("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -674,17 +683,18 @@ Partial Public Module UserCode
 			If rows23.Count > 0 Then
 				For Each row36 In rows23
 					Dim a As Integer = 0
-					For i12 As Integer = 0 To row36("装入位号").split(" ").length - 1
-						Output.Show(row36("装入位号").split(" ")(i12))
-						Dim row37 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row36("装入位号").split(" ")(i12) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row36("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i12 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i12))
+						Dim row37 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i12) & " *' or ' ' + 装入位号 like '* " & positions(i12) & "') and 单机量 > 0 ", "", 0)
 
 						If row37 IsNot Nothing Then
-							row37("装入位号") = row37("装入位号").Replace(row36("装入位号").split(" ")(i12), "").trim
+							row37("装入位号") = (" " & row37("装入位号") & " ").Replace(" " & positions(i12) & " ", " ").trim
 							If a = 0 Then
 								row37("单机量") += row36("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -732,17 +742,18 @@ Partial Public Module UserCode
 			If rows25.Count > 0 Then
 				For Each row40 In rows25
 					Dim a As Integer = 0
-					For i13 As Integer = 0 To row40("装入位号").split(" ").length - 1
-						Output.Show(row40("装入位号").split(" ")(i13))
-						Dim row41 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row40("装入位号").split(" ")(i13) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row40("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i13 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i13))
+						Dim row41 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i13) & " *' or ' ' + 装入位号 like '* " & positions(i13) & "') and 单机量 > 0 ", "", 0)
 
 						If row41 IsNot Nothing Then
-							row41("装入位号") = row41("装入位号").Replace(row40("装入位号").split(" ")(i13), "").trim
+							row41("装入位号") = (" " & row41("装入位号") & " ").Replace(" " & positions(i13) & " ", " ").trim
 							If a = 0 Then
 								row41("单机量") += row40("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -783,17 +794,18 @@ Partial Public Module UserCode
 			If rows27.Count > 0 Then
 				For Each row44 In rows27
 					Dim a As Integer = 0
-					For i14 As Integer = 0 To row44("装入位号").split(" ").length - 1
-						Output.Show(row44("装入位号").split(" ")(i14))
-						Dim row45 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row44("装入位号").split(" ")(i14) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row44("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i14 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i14))
+						Dim row45 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i14) & " *' or ' ' + 装入位号 like '* " & positions(i14) & "') and 单机量 > 0 ", "", 0)
 
 						If row45 IsNot Nothing Then
-							row45("装入位号") = row45("装入位号").Replace(row44("装入位号").split(" ")(i14), "").trim
+							row45("装入位号") = (" " & row45("装入位号") & " ").Replace(" " & positions(i14) & " ", " ").trim
 							If a = 0 Then
 								row45("单机量") += row44("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If
@@ -860,17 +872,18 @@ Partial Public Module UserCode
 			If rows91.Count > 0 Then
 				For Each row901 In rows91
 					Dim a As Integer = 0
-					For i901 As Integer = 0 To row901("装入位号").split(" ").length - 1
-						Output.Show(row901("装入位号").split(" ")(i901))
-						Dim row902 = GlobalProperties.DataTables("临时结果").Find("装入位号 like '*" & row901("装入位号").split(" ")(i901) & "*' and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(row901("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i901 As Integer = 0 To positions.length - 1
+						Output.Show(positions(i901))
+						Dim row902 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i901) & " *' or ' ' + 装入位号 like '* " & positions(i901) & "') and 单机量 > 0 ", "", 0)
 
 						If row902 IsNot Nothing Then
-							row902("装入位号") = row902("装入位号").Replace(row901("装入位号").split(" ")(i901), "").trim
+							row902("装入位号") = (" " & row902("装入位号") & " ").Replace(" " & positions(i901) & " ", " ").trim
 							If a = 0 Then
 								row902("单机量") += row901("单机量")
 							End If
+							a = 1
 						End If
-						a = 1
 					Next
 				Next
 			End If

@@ -339,7 +339,8 @@ Partial Public Module UserCode
                 sheet(rowIndex + 1, cellCol).Value = tbl.Rows(rowIndex)(cellCol)
             Next
         Next
-        ' The folder c:\reports must already exist, and each export overwrites the previous file.
+        ' The folder c:\reports is created when missing, and each export overwrites the previous file.
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName("c:\reports\技术文件更改.xls"))
         xlsBook.Save("c:\reports\技术文件更改.xls")
         Dim proc As New Foxtable.Process
         proc.File = "c:\reports\技术文件更改.xls"
@@ -377,7 +378,7 @@ Partial Public Module UserCode
             fill.Distinct = False
             fill.Fill()
             ' Only the rows just filled for this row (no production quantity yet) receive its production quantity.
-            rows = GlobalProperties.DataTables("机芯车间发料表").Select("前工序清单编号 = '" & listRow("前工序清单编号") & "' And 生产数量 Is Null")
+            rows = GlobalProperties.DataTables("机芯车间发料表").Select("前工序清单编号 = '" & Replace(listRow("前工序清单编号") & "", "'", "''") & "' And 生产数量 Is Null")
             For Each row In rows
                 row("生产数量") = listRow("生产数量")
                 ' Issue quantity is per-unit quantity times production quantity. For example, 2 ×
@@ -391,7 +392,7 @@ Partial Public Module UserCode
         GlobalProperties.Tables("机芯车间发料表").Cols("生产数量").Visible = True
         GlobalProperties.Tables("机芯车间发料表").Cols("前工序清单编号").Visible = True
         GlobalProperties.Tables("机芯车间发料表").Sort = "前工序清单编号"
-        GlobalProperties.Tables("机芯车间发料表").Sort = "分工"
+        GlobalProperties.Tables("机芯车间发料表").Sort = "前工序清单编号, 分工"
         GlobalProperties.DataTables("机芯车间发料表").Save()
     End Sub
 
@@ -455,9 +456,9 @@ Partial Public Module UserCode
     ''''' <param name="e">WinForm 事件参数</param>
     ''''' <remarks></remarks>
     Public Sub BeforeClose_7fb7f9fd(ByVal e As FormEventArgs)
-        ' The row is saved before it is locked.
-        GlobalProperties.Tables("清单列表").Current.Save()
+        ' The row is locked before it is saved, so the lock is stored.
         GlobalProperties.Tables("清单列表").Current.Locked = True
+        GlobalProperties.Tables("清单列表").Current.Save()
     End Sub
 
     ''''' <summary>

@@ -161,7 +161,7 @@ Partial Public Module UserCode
             fl.Distinct = False
             fl.Fill()
             ' Only the rows just filled for this plan row (no 生产数量 yet) receive its 生产数量.
-            Dim drc1 As List(Of DataRow) = DataTables("机芯车间发料表").Select("前工序清单编号 = '" & rw("前工序清单编号") & "' And 生产数量 Is Null")
+            Dim drc1 As List(Of DataRow) = DataTables("机芯车间发料表").Select("前工序清单编号 = '" & Replace(rw("前工序清单编号") & "", "'", "''") & "' And 生产数量 Is Null")
             For Each dr1 In drc1
                 dr1("生产数量") = rw("生产数量")
                 ' Issue quantity is per-unit quantity times plan quantity, for example 4 × 50 =

@@ -81,10 +81,11 @@ Partial Module UserCode
 
     Public Sub Click_b3415317(ByVal e As Foxtable.ControlEventArgs)
         '【不要修改此过程名】
-        If GlobalProperties.User.Name = GlobalProperties.Tables("技术文件更改单列表").Current("制单人") OrElse GlobalProperties.User.Name = "开发者" OrElse GlobalProperties.User.Name = "管理员" Then
-            ' Only the current row's 制单人, 开发者 or 管理员 reach this save.
+        If GlobalProperties.User.Name = GlobalProperties.Tables("技术文件更改单列表").Current?("制单人") OrElse GlobalProperties.User.Name = "开发者" OrElse GlobalProperties.User.Name = "管理员" Then
+            ' Only the current row's 制单人, 开发者 or 管理员 reach this save; with no current row there is
+            ' only the grid to save.
             GlobalProperties.DataTables("技术文件更改单查询窗口_Table1").Save()
-            GlobalProperties.Tables("技术文件更改单列表").Current.Save()
+            GlobalProperties.Tables("技术文件更改单列表").Current?.Save()
             Exit Sub
         Else
             System.Windows.Forms.MessageBox.Show("只有制单人才能保存!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -387,6 +387,7 @@ Partial Public Module UserCode
         Next r
 
         '保存文件
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName("c:\reports\订单成本.xls"))
         xlsBook.Save("c:\reports\订单成本.xls")
 
         '打开Excel文件

@@ -126,7 +126,7 @@ Partial Public Module UserCode
 
     End Sub
     Public Sub Click_bc849816(ByVal e As Foxtable.ControlEventArgs)
-        If Tables("清单列表").Current("技术文件更改单号") = Nothing Then
+        If Tables("清单列表").Current?("技术文件更改单号") = Nothing Then
             MessageBox.Show("此订单未使用技术文件更改单", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             ' Only the one change notice is loaded, so Find below searches that small set.
@@ -216,7 +216,8 @@ Partial Public Module UserCode
                 S(r + 1, c).Value = T.Rows(r)(c)
             Next
         Next
-        ' The folder c:\reports must already exist for the save to succeed.
+        ' The folder c:\reports is created when missing.
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName("c:\reports\清单成本.xls"))
         Excel.Save("c:\reports\清单成本.xls")
         ' Starting a Process on the file opens it with the program Windows has associated with
         ' .xls.
@@ -275,6 +276,8 @@ Partial Public Module UserCode
         End If
     End Sub
     Public Sub AfterClose_cc505848(ByVal e As Foxtable.FormEventArgs)
+        ' With no current notice (a query found none) there is no row to lock.
+        If Tables("技术文件更改单列表").Current Is Nothing Then Return
         Tables("技术文件更改单列表").Current.Locked = True
         Tables("技术文件更改单列表").Current.Save()
     End Sub
@@ -287,7 +290,7 @@ Partial Public Module UserCode
         Dim rs As List(Of Foxtable.DataRow) = DataTables("技术文件更改单查询窗口_Table1").Select("更改单号 Is null")   '需要获取的数据行集合
         For Each r As Foxtable.DataRow In rs  '循环处理每一行数据
             r("功能") = "配管参数/客户要求"  '改变单元格的值
-            r("更改单号") = Tables("技术文件更改单列表").Current("技术文件更改单号")
+            r("更改单号") = Tables("技术文件更改单列表").Current?("技术文件更改单号")
         Next
         DataTables("技术文件更改单查询窗口_Table1").Save()
     End Sub

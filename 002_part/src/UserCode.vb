@@ -6,7 +6,7 @@ Partial Public Module UserCode
     '------------------此文件用于编写窗体本身的事件------------------
 
     Public Sub Click_0080941a(ByVal e As Foxtable.ControlEventArgs)
-        If Tables("清单列表").Current("前工序清单编号") = Nothing Then
+        If Tables("清单列表").Current?("前工序清单编号") = Nothing Then
             MessageBox.Show("此订单无前工序清单", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If

@@ -154,5 +154,17 @@ Public Class ChangeOrderTests
             Assert.That(Stored("技术文件更改", "材料编码,单机量"), [Is].EqualTo({If(saved, "A01,3", "A01,"), "Z09,"}))
             Assert.That(Stored("技术文件更改单列表", "技术要求"), [Is].EqualTo({If(saved, "加固", "")}))
         Next
+        ' The list window opens on an empty list: with no current order, 保存 stores the grid alone and
+        ' closing locks nothing.
+        Dim errors As New List(Of String)
+        Dim onError As Threading.ThreadExceptionEventHandler = Sub(s, e) errors.Add(e.Exception.Message)
+        AddHandler Application.ThreadException, onError
+        Ribbon(List)
+        TypeCell(Control(View, "Table1"), 0, "单机量", "4")
+        Click(View, "保存")
+        Forms(View).Close()
+        RemoveHandler Application.ThreadException, onError
+        Assert.That(Messages.Concat(errors), [Is].Empty)
+        Assert.That(Stored("技术文件更改", "材料编码,单机量"), [Is].EqualTo({"A01,4", "Z09,"}))
     End Sub
 End Class

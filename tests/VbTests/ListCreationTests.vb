@@ -51,6 +51,27 @@ Public Class ListCreationTests
             [Is].EqualTo({"D001", "李工", "M1", "带YUV机芯", 1, True}))
     End Sub
     <Test>
+    Public Sub SwapRowsTakeWholePositionsAndTheirQuantityOnce()
+        Open("开发者")
+        Seed("基础清单", "型号,材料编码,单机量,装入位号,分工,功能",
+             "M1", "B10", 1.0, "R10 R11", "插件", "总清单",
+             "M1", "A01", 1.0, "R1", "插件", "总清单",
+             "M1", "A02", 2.0, "C3 C4", "插件", "总清单")
+        Seed("可选功能", "型号,材料编码,单机量,装入位号,分工,功能",
+             "M1", "A01", -1.0, "R1", "插件", "带YUV",
+             "M1", "A02", -1.0, "X9  C3", "插件", "带YUV",
+             "M1", "A05", -1.0, Nothing, "插件", "带YUV")
+        Ribbon("清单生成")
+        OrderInfo()
+        Click("清单生成", "创建前工序清单")
+        Choose("客户清单生成器", "型号", "M1")
+        Control("客户清单生成器", "功能描述").Value = "带YUV机芯"
+        Control("客户清单生成器", "CBA4").Checked = True
+        Click("客户清单生成器", "生成")
+        Assert.That(Stored("客户清单", "材料编码,单机量,装入位号"), [Is].EqualTo({"B10,1,R10 R11", "A02,1,C4"}))
+    End Sub
+
+    <Test>
     Public Sub OrderFormButtonsCancelAndFinishRules()
         Open("开发者")
         Seed("清单列表", "订单号", "D000")

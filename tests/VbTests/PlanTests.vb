@@ -105,7 +105,7 @@ Public Class PlanTests
         Click("发料清单查询窗口", "发料明细")
         Assert.That(issue.Rows.Select(Function(r) r("装入位号") & " " & r("前工序清单编号") & " " & r("生产数量") & " " & r("发料数量")),
                     [Is].EquivalentTo({"R1 F1 50 100", "R2 F1 50 50", "R3 F1 50 50", "R4 F2 10 30", "R5 F2 10 10"}))
-        Assert.That(issue.Rows.Select(Function(r) r("分工")), [Is].Ordered)
+        Assert.That(issue.Rows.Select(Function(r) r("前工序清单编号") & " " & r("分工")), [Is].Ordered)
         Assert.That(Stored("机芯车间发料表").Length, [Is].EqualTo(5))
         Assert.That(issue.Cols.All(Function(c) c.Visible), [Is].True)
         Forms("发料清单查询窗口").Close()
@@ -115,16 +115,16 @@ Public Class PlanTests
     <Test>
     Public Sub ListPlannedTwiceOnADayIssuesEachPlanRowsQuantity()
         Open("张三")
-        Seed("客户清单", "清单编号,材料编码,单机量,装入位号,分工", "F1", "A01", 2, "R1", "插件")
-        Seed("机芯生产计划表", "生产日期,订单号,前工序清单编号,生产数量", Day, "O1", "F1", 50, Day, "O2", "F1", 20)
+        Seed("客户清单", "清单编号,材料编码,单机量,装入位号,分工", "F1", "A01", 2, "R1", "插件", "F'2", "A01", 1, "R2", "插件")
+        Seed("机芯生产计划表", "生产日期,订单号,前工序清单编号,生产数量", Day, "O1", "F1", 50, Day, "O2", "F1", 20, Day, "O3", "F'2", 10)
         Ribbon("发料清单查询窗口")
         Control("发料清单查询窗口", "生产日期").Value = Day
         Click("发料清单查询窗口", "查询")
         Click("发料清单查询窗口", "发料明细")
-        Assert.That(Shown("机芯车间发料表", "生产数量"), [Is].EquivalentTo({"50", "20"}))
-        Assert.That(Shown("机芯车间发料表", "发料数量"), [Is].EquivalentTo({"100", "40"}))
+        Assert.That(Shown("机芯车间发料表", "生产数量"), [Is].EquivalentTo({"50", "20", "10"}))
+        Assert.That(Shown("机芯车间发料表", "发料数量"), [Is].EquivalentTo({"100", "40", "10"}))
         Click("发料清单查询窗口", "发料表")
-        Assert.That(Shown("机芯车间发料表", "发料数量"), [Is].EqualTo({"140"}))
+        Assert.That(Shown("机芯车间发料表", "发料数量"), [Is].EqualTo({"150"}))
     End Sub
 
     Private Sub OpenOrder(user As String)

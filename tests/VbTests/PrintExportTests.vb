@@ -151,6 +151,7 @@ Public Class PrintExportTests
         Ribbon("清单成本计算器")
         Choose("清单成本计算器", "前工序清单编号", "F1")
         Click("清单成本计算器", "计算")
+        If IO.Directory.Exists("c:/reports") Then IO.Directory.Delete("c:/reports", True)
         Export("清单成本计算器")
         Assert.That(Sheet("清单成本.xls"), [Is].EqualTo({"材料编码 | 材料名称 | 型号规格 | 单机量 | 说明 | 单价 | 金额",
             "A01 | 电阻 | 1K | 2 |  | 2.5 | 5", "A02 | 电容 |  | 3 |  | 0.5 | 1.5", "总计 |  |  |  |  |  | 6.5"}))
