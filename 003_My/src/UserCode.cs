@@ -510,14 +510,11 @@ public sealed class UserCode
 		}
 		
 		//以下默认新变量
-		int c1 = ts.LeftCol;
-		// Despite its name, r1 holds the rightmost selected column, and it is the upper bound of
-		// the loop.
-		int r1 = ts.RightCol;
-		int col = c1;
+		int c2 = ts.RightCol;
+		int col = ts.LeftCol;
 
 		//遍历选中的各列，跳过小于1的列
-		while (col <= r1)
+		while (col <= c2)
 		{
 			// Columns with an index below 1 are skipped and are never checked for being numeric. A
 			// selection of columns 0 to 3 therefore tests only columns 1, 2 and 3.
