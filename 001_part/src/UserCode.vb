@@ -2,7 +2,7 @@ Option Compare Text
 
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
 
     Public Sub DoubleClick(ByVal e As Foxtable.RowColEventArgs)
         ' Doubling single quotes keeps quoted order numbers from breaking the filter.

@@ -2,7 +2,7 @@ Option Compare Text
 Imports Foxtable
 Imports Foxtable.GlobalProperties
 
-Public Module UserCode
+Partial Public Module UserCode
 
     '请在此类中添加您的窗体事件代码。代码写好后点上面的保存按钮保存代码。运行时双击窗体的右上角可以执行窗体中的代码。
 
@@ -47,11 +47,11 @@ Public Module UserCode
         ''获取清单编号子表的空值
         Dim rows As List(Of DataRow) = DataTables("后工序清单查询修改_Table1").Select("清单编号 Is null")
         ''将子表的清单编号改为母表中的清单编号
-        For Each drs As DataRow In rows
+        For Each dr As DataRow In rows
             ' Rows added in this form leave 清单编号 blank, so they are stamped with the current
             ' list's number before saving. Without this they would not match the load filter and
             ' would not reappear next time.
-            drs("清单编号") = Tables("清单列表").Current("后工序清单编号")
+            dr("清单编号") = Tables("清单列表").Current("后工序清单编号")
         Next
         ''将数据进行保存
         DataTables("后工序清单查询修改_Table1").Save()
@@ -144,9 +144,9 @@ Public Module UserCode
                     sql.ConnectionName = "技术文件"
 
                     '单价赋值
-                    Dim dj5 As Double = sql.ExecuteScalar
+                    Dim price As Double = sql.ExecuteScalar
                     '赋值
-                    r("单价") = dj5
+                    r("单价") = price
 
                 Next
             End If
@@ -176,7 +176,7 @@ Public Module UserCode
             '开始汇总
             tb.Subtotal(False)
 
-            ' Saved after the subtotal so the prices written above are kept.
+            ' Saves the prices written above.
             DataTables("清单成本计算临时表").Save()
         ElseIf e.Form.Controls("单选后工序清单").checked = True Then
             '筛选条件
@@ -206,9 +206,9 @@ Public Module UserCode
                     sql.ConnectionName = "技术文件"
 
                     '单价赋值
-                    Dim dj5 As Double = sql.ExecuteScalar
+                    Dim price As Double = sql.ExecuteScalar
                     '赋值
-                    r("单价") = dj5
+                    r("单价") = price
                 Next
             End If
 
@@ -234,7 +234,7 @@ Public Module UserCode
             tb.SubtotalGroups.Add(g)
             '开始汇总
             tb.Subtotal(False)
-            ' Saved after the subtotal so the prices written above are kept.
+            ' Saves the prices written above.
             DataTables("清单成本计算临时表").Save()
         End If
     End Sub
