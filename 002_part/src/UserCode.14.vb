@@ -12,8 +12,9 @@ Partial Public Module UserCode
 #Region "按钮[根据机芯料上架只连接线路图（标准化）无结果的],Click事件(Sub Click_596d780c(ByVal e As Foxtable.ControlEventArgs))"
 	''' <summary>
 	''' Builds the customer list for the model on the current 清单列表 row. It loads the base list,
-	''' applies each ticked option in a fixed order, then sets the CRT socket, copies remarks, does
-	''' the optional deletions, stamps the list number, and appends everything to 客户清单 and saves it.
+	''' applies each ticked option in a fixed order (配管参数/客户要求 after the CRT socket is set),
+	''' copies remarks, does the optional deletions, stamps the list number, and appends everything
+	''' to 客户清单 and saves it.
 	''' Each option runs in two passes: its negative rows strip positions and quantity from existing
 	''' rows, then its positive rows are merged into 总清单.
 	''' </summary>
@@ -76,31 +77,31 @@ Partial Public Module UserCode
 			' This is not limited to the current option. Every negative row in the temporary table
 			' at this point is treated as a swap, including negative rows from the base list when
 			' this is the first ticked option.
-			Dim rows1 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows1.Count > 0 Then
-				For Each row0 In rows1
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row0("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i0 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i0))
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
 						' Matching takes the position as a whole word of the position text and
 						' the first hit in table order, so R1 does not hit a row listing only
 						' R10. Only rows with a positive quantity are searched, so swap rows
 						' never target each other.
-						Dim row1 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i0) & " *' or ' ' + 装入位号 like '* " & positions(i0) & "') and 单机量 > 0 ", "", 0)
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row1 IsNot Nothing Then
+						If target IsNot Nothing Then
 							' Replace removes the position as a whole word from the target row.
 							' Removing R2 from "R1 R2 R3" leaves "R1 R3".
-							row1("装入位号") = (" " & row1("装入位号") & " ").Replace(" " & positions(i0) & " ", " ").trim
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							' The flag makes a swap row's quantity count once, not once per
 							' position. Example: a row with 单机量 -1 and positions "C5 C6" subtracts
 							' 1 from the row found for C5 and only strips C6 from the row found
 							' for it. The flag is set only once a row matched, so the quantity goes
 							' to the first position that finds a row.
 							If a = 0 Then
-								row1("单机量") += row0("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -123,20 +124,18 @@ Partial Public Module UserCode
 			f1.Filter = "单机量 > 0 and 功能 = '单声道单AV前三后六'"
 			f1.Fill()
 
-			Dim rows2 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '单声道单AV前三后六'")
-
-			For Each row In rows2
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '单声道单AV前三后六'")
 				' The merge key is 材料编码 plus 分工, and only rows labeled 总清单 are targets. A hit adds
 				' the quantity and appends the positions with a space, e.g. 2 at "R1 R2" plus 1 at
 				' "R9" becomes 3 at "R1 R2 R9".
-				Dim row3 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row("材料编码") & "' And 分工 = '" & row("分工") & "'", "", 0)
-				If row3 IsNot Nothing Then
-					row3("单机量") += row("单机量")
-					row3("装入位号") = row3("装入位号") & " " & row("装入位号")
-				ElseIf row3 Is Nothing Then
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
 					' An unmatched option row is relabeled so it survives the delete below and can
 					' be a merge target for later options.
-					row("功能") = "总清单"
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -155,20 +154,20 @@ Partial Public Module UserCode
 			f2.Filter = "单机量 < 0 and 功能 = '单声道双AV前三后六'"
 			f2.Fill()
 
-			Dim rows21 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows21.Count > 0 Then
-				For Each row20 In rows21
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row20("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i20 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i20))
-						Dim row21 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i20) & " *' or ' ' + 装入位号 like '* " & positions(i20) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row21 IsNot Nothing Then
-							row21("装入位号") = (" " & row21("装入位号") & " ").Replace(" " & positions(i20) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row21("单机量") += row20("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -187,15 +186,13 @@ Partial Public Module UserCode
 			f3.Filter = "单机量 > 0 and 功能 = '单声道双AV前三后六'"
 			f3.Fill()
 
-			Dim rows22 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '单声道双AV前三后六'")
-
-			For Each row In rows22
-				Dim row22 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row("材料编码") & "' And 分工 = '" & row("分工") & "'", "", 0)
-				If row22 IsNot Nothing Then
-					row22("单机量") += row("单机量")
-					row22("装入位号") = row22("装入位号") & " " & row("装入位号")
-				ElseIf row22 Is Nothing Then
-					row("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '单声道双AV前三后六'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -214,20 +211,20 @@ Partial Public Module UserCode
 			f4.Filter = "单机量 < 0 and 功能 = '双声道单AV'"
 			f4.Fill()
 
-			Dim rows4 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows4.Count > 0 Then
-				For Each row4 In rows4
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row4("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i4 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i4))
-						Dim row5 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i4) & " *' or ' ' + 装入位号 like '* " & positions(i4) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row5 IsNot Nothing Then
-							row5("装入位号") = (" " & row5("装入位号") & " ").Replace(" " & positions(i4) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row5("单机量") += row4("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -246,15 +243,13 @@ Partial Public Module UserCode
 			f5.Filter = "单机量 > 0 and 功能 = '双声道单AV'"
 			f5.Fill()
 
-			Dim rows6 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '双声道单AV'")
-
-			For Each row6 In rows6
-				Dim row7 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row6("材料编码") & "' And 分工 = '" & row6("分工") & "'", "", 0)
-				If row7 IsNot Nothing Then
-					row7("单机量") += row6("单机量")
-					row7("装入位号") = row7("装入位号") & " " & row6("装入位号")
-				ElseIf row7 Is Nothing Then
-					row6("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '双声道单AV'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -272,20 +267,20 @@ Partial Public Module UserCode
 			f6.Filter = "单机量 < 0 and 功能 = '带YUV'"
 			f6.Fill()
 
-			Dim rows7 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows7.Count > 0 Then
-				For Each row8 In rows7
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row8("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i5 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i5))
-						Dim row9 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i5) & " *' or ' ' + 装入位号 like '* " & positions(i5) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row9 IsNot Nothing Then
-							row9("装入位号") = (" " & row9("装入位号") & " ").Replace(" " & positions(i5) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row9("单机量") += row8("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -304,15 +299,13 @@ Partial Public Module UserCode
 			f7.Filter = "单机量 > 0 and 功能 = '带YUV'"
 			f7.Fill()
 
-			Dim rows8 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '带YUV'")
-
-			For Each row10 In rows8
-				Dim row11 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row10("材料编码") & "' And 分工 = '" & row10("分工") & "'", "", 0)
-				If row11 IsNot Nothing Then
-					row11("单机量") += row10("单机量")
-					row11("装入位号") = row11("装入位号") & " " & row10("装入位号")
-				ElseIf row11 Is Nothing Then
-					row10("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '带YUV'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -330,20 +323,20 @@ Partial Public Module UserCode
 			f8.Filter = "单机量 < 0 and 功能 = '宽电源'"
 			f8.Fill()
 
-			Dim rows11 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows11.Count > 0 Then
-				For Each row12 In rows11
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row12("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i6 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i6))
-						Dim row13 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i6) & " *' or ' ' + 装入位号 like '* " & positions(i6) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row13 IsNot Nothing Then
-							row13("装入位号") = (" " & row13("装入位号") & " ").Replace(" " & positions(i6) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row13("单机量") += row12("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -362,15 +355,13 @@ Partial Public Module UserCode
 			f9.Filter = "单机量 > 0 and 功能 = '宽电源'"
 			f9.Fill()
 
-			Dim rows12 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '宽电源'")
-
-			For Each row14 In rows12
-				Dim row15 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row14("材料编码") & "' And 分工 = '" & row14("分工") & "'", "", 0)
-				If row15 IsNot Nothing Then
-					row15("单机量") += row14("单机量")
-					row15("装入位号") = row15("装入位号") & " " & row14("装入位号")
-				ElseIf row15 Is Nothing Then
-					row14("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '宽电源'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -388,20 +379,20 @@ Partial Public Module UserCode
 			f10.Filter = "单机量 < 0 and 功能 = '宽电源(CQ0765)'"
 			f10.Fill()
 
-			Dim rows13 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows13.Count > 0 Then
-				For Each row16 In rows13
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row16("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i7 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i7))
-						Dim row17 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i7) & " *' or ' ' + 装入位号 like '* " & positions(i7) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row17 IsNot Nothing Then
-							row17("装入位号") = (" " & row17("装入位号") & " ").Replace(" " & positions(i7) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row17("单机量") += row16("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -420,15 +411,13 @@ Partial Public Module UserCode
 			f11.Filter = "单机量 > 0 and 功能 = '宽电源(CQ0765)'"
 			f11.Fill()
 
-			Dim rows14 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '宽电源(CQ0765)'")
-
-			For Each row18 In rows14
-				Dim row19 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row18("材料编码") & "' And 分工 = '" & row18("分工") & "'", "", 0)
-				If row19 IsNot Nothing Then
-					row19("单机量") += row18("单机量")
-					row19("装入位号") = row19("装入位号") & " " & row18("装入位号")
-				ElseIf row19 Is Nothing Then
-					row18("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '宽电源(CQ0765)'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -446,20 +435,20 @@ Partial Public Module UserCode
 			f12.Filter = "单机量 < 0 and 功能 = '带枕校'"
 			f12.Fill()
 
-			Dim rows15 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows15.Count > 0 Then
-				For Each row20 In rows15
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row20("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i8 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i8))
-						Dim row21 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i8) & " *' or ' ' + 装入位号 like '* " & positions(i8) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row21 IsNot Nothing Then
-							row21("装入位号") = (" " & row21("装入位号") & " ").Replace(" " & positions(i8) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row21("单机量") += row20("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -478,15 +467,13 @@ Partial Public Module UserCode
 			f13.Filter = "单机量 > 0 and 功能 = '带枕校'"
 			f13.Fill()
 
-			Dim rows16 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '带枕校'")
-
-			For Each row22 In rows16
-				Dim row23 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row22("材料编码") & "' And 分工 = '" & row22("分工") & "'", "", 0)
-				If row23 IsNot Nothing Then
-					row23("单机量") += row22("单机量")
-					row23("装入位号") = row23("装入位号") & " " & row22("装入位号")
-				ElseIf row23 Is Nothing Then
-					row22("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '带枕校'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -504,20 +491,20 @@ Partial Public Module UserCode
 			f14.Filter = "单机量 < 0 and 功能 = '待机线路(普通电源)'"
 			f14.Fill()
 
-			Dim rows17 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows17.Count > 0 Then
-				For Each row24 In rows17
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row24("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i9 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i9))
-						Dim row25 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i9) & " *' or ' ' + 装入位号 like '* " & positions(i9) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row25 IsNot Nothing Then
-							row25("装入位号") = (" " & row25("装入位号") & " ").Replace(" " & positions(i9) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row25("单机量") += row24("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -536,15 +523,13 @@ Partial Public Module UserCode
 			f15.Filter = "单机量 > 0 and 功能 = '待机线路(普通电源)'"
 			f15.Fill()
 
-			Dim rows18 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '待机线路(普通电源)'")
-
-			For Each row26 In rows18
-				Dim row27 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row26("材料编码") & "' And 分工 = '" & row26("分工") & "'", "", 0)
-				If row27 IsNot Nothing Then
-					row27("单机量") += row26("单机量")
-					row27("装入位号") = row27("装入位号") & " " & row26("装入位号")
-				ElseIf row27 Is Nothing Then
-					row26("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '待机线路(普通电源)'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -562,20 +547,20 @@ Partial Public Module UserCode
 			f16.Filter = "单机量 < 0 and 功能 = '待机线路(宽电源)'"
 			f16.Fill()
 
-			Dim rows19 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows19.Count > 0 Then
-				For Each row28 In rows19
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row28("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i10 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i10))
-						Dim row29 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i10) & " *' or ' ' + 装入位号 like '* " & positions(i10) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row29 IsNot Nothing Then
-							row29("装入位号") = (" " & row29("装入位号") & " ").Replace(" " & positions(i10) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row29("单机量") += row28("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -594,15 +579,13 @@ Partial Public Module UserCode
 			f17.Filter = "单机量 > 0 and 功能 = '待机线路(宽电源)'"
 			f17.Fill()
 
-			Dim rows20 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '待机线路(宽电源)'")
-
-			For Each row30 In rows20
-				Dim row31 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row30("材料编码") & "' And 分工 = '" & row30("分工") & "'", "", 0)
-				If row31 IsNot Nothing Then
-					row31("单机量") += row30("单机量")
-					row31("装入位号") = row31("装入位号") & " " & row30("装入位号")
-				ElseIf row31 Is Nothing Then
-					row30("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '待机线路(宽电源)'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -620,20 +603,20 @@ Partial Public Module UserCode
 			f18.Filter = "单机量 < 0 and 功能 = 'NTSC制式'"
 			f18.Fill()
 
-			Dim rows21 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows21.Count > 0 Then
-				For Each row32 In rows21
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row32("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i11 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i11))
-						Dim row33 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i11) & " *' or ' ' + 装入位号 like '* " & positions(i11) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row33 IsNot Nothing Then
-							row33("装入位号") = (" " & row33("装入位号") & " ").Replace(" " & positions(i11) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row33("单机量") += row32("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -652,15 +635,13 @@ Partial Public Module UserCode
 			f19.Filter = "单机量 > 0 and 功能 = 'NTSC制式'"
 			f19.Fill()
 
-			Dim rows22 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = 'NTSC制式'")
-
-			For Each row34 In rows22
-				Dim row35 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row34("材料编码") & "' And 分工 = '" & row34("分工") & "'", "", 0)
-				If row35 IsNot Nothing Then
-					row35("单机量") += row34("单机量")
-					row35("装入位号") = row35("装入位号") & " " & row34("装入位号")
-				ElseIf row35 Is Nothing Then
-					row34("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = 'NTSC制式'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -678,20 +659,20 @@ Partial Public Module UserCode
 			f20.Filter = "单机量 < 0 and 功能 = '带S端子'"
 			f20.Fill()
 
-			Dim rows23 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows23.Count > 0 Then
-				For Each row36 In rows23
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row36("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i12 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i12))
-						Dim row37 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i12) & " *' or ' ' + 装入位号 like '* " & positions(i12) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row37 IsNot Nothing Then
-							row37("装入位号") = (" " & row37("装入位号") & " ").Replace(" " & positions(i12) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row37("单机量") += row36("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -710,15 +691,13 @@ Partial Public Module UserCode
 			f21.Filter = "单机量 > 0 and 功能 = '带S端子'"
 			f21.Fill()
 
-			Dim rows24 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '带S端子'")
-
-			For Each row38 In rows24
-				Dim row39 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row38("材料编码") & "' And 分工 = '" & row38("分工") & "'", "", 0)
-				If row39 IsNot Nothing Then
-					row39("单机量") += row38("单机量")
-					row39("装入位号") = row39("装入位号") & " " & row38("装入位号")
-				ElseIf row39 Is Nothing Then
-					row38("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '带S端子'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -737,20 +716,20 @@ Partial Public Module UserCode
 			f22.Filter = "单机量 < 0 and 功能 = '14寸3C(固定)'"
 			f22.Fill()
 
-			Dim rows25 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows25.Count > 0 Then
-				For Each row40 In rows25
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row40("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i13 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i13))
-						Dim row41 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i13) & " *' or ' ' + 装入位号 like '* " & positions(i13) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row41 IsNot Nothing Then
-							row41("装入位号") = (" " & row41("装入位号") & " ").Replace(" " & positions(i13) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row41("单机量") += row40("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -769,12 +748,10 @@ Partial Public Module UserCode
 			f23.Filter = "单机量 > 0 and 功能 = '14寸3C(固定)'"
 			f23.Fill()
 
-			Dim rows26 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '14寸3C(固定)'")
-
 			' Fixed 3C rows are relabeled without merging, so a part already in the list stays as
 			' a separate row with its own remark.
-			For Each row42 In rows26
-				row42("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '14寸3C(固定)'")
+				optionRow("功能") = "总清单"
 			Next
 		End If
 
@@ -789,20 +766,20 @@ Partial Public Module UserCode
 			f24.Filter = "单机量 < 0 and 功能 = '21寸3C(固定)'"
 			f24.Fill()
 
-			Dim rows27 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows27.Count > 0 Then
-				For Each row44 In rows27
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row44("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i14 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i14))
-						Dim row45 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i14) & " *' or ' ' + 装入位号 like '* " & positions(i14) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row45 IsNot Nothing Then
-							row45("装入位号") = (" " & row45("装入位号") & " ").Replace(" " & positions(i14) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row45("单机量") += row44("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -821,21 +798,18 @@ Partial Public Module UserCode
 			f25.Filter = "单机量 > 0 and 功能 = '21寸3C(固定)'"
 			f25.Fill()
 
-			Dim rows28 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '21寸3C(固定)'")
-
-			For Each row46 In rows28
-				row46("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '21寸3C(固定)'")
+				optionRow("功能") = "总清单"
 			Next
 		End If
 
 		'处理CRT管座的可选物料
-		Dim row51 As Foxtable.DataRow = GlobalProperties.DataTables("临时结果").Find("[材料名称] = 'CRT管座'", "", 0)
+		Dim socketRow As Foxtable.DataRow = GlobalProperties.DataTables("临时结果").Find("[材料名称] = 'CRT管座'", "", 0)
 		' Only the first row named CRT管座 is changed. It is made the current row of the table view
 		' because the edits below go through Current. If no socket option is selected, code and
 		' spec stay as loaded; 材料名称 stays CRT管座 in every case.
-		If row51 IsNot Nothing Then
-			Dim row_index = GlobalProperties.Tables("临时结果").FindRow(row51)
-			GlobalProperties.Tables("临时结果").Position = row_index
+		If socketRow IsNot Nothing Then
+			GlobalProperties.Tables("临时结果").Position = GlobalProperties.Tables("临时结果").FindRow(socketRow)
 
 			If e.Form.Controls("单选粗颈").checked = True Then
 				GlobalProperties.Tables("临时结果").Current("材料编码") = "1.P.7.A00005X01"
@@ -867,20 +841,20 @@ Partial Public Module UserCode
 			f90.Filter = "单机量 < 0"
 			f90.Fill()
 
-			Dim rows91 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
+			Dim swapRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("[单机量] < 0 ")
 
-			If rows91.Count > 0 Then
-				For Each row901 In rows91
+			If swapRows.Count > 0 Then
+				For Each swapRow In swapRows
 					Dim a As Integer = 0
-					Dim positions As String() = Convert.ToString(row901("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-					For i901 As Integer = 0 To positions.length - 1
-						Output.Show(positions(i901))
-						Dim row902 = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i901) & " *' or ' ' + 装入位号 like '* " & positions(i901) & "') and 单机量 > 0 ", "", 0)
+					Dim positions As String() = Convert.ToString(swapRow("装入位号")).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+					For i As Integer = 0 To positions.length - 1
+						Output.Show(positions(i))
+						Dim target = GlobalProperties.DataTables("临时结果").Find("(' ' + 装入位号 like '* " & positions(i) & " *' or ' ' + 装入位号 like '* " & positions(i) & "') and 单机量 > 0 ", "", 0)
 
-						If row902 IsNot Nothing Then
-							row902("装入位号") = (" " & row902("装入位号") & " ").Replace(" " & positions(i901) & " ", " ").trim
+						If target IsNot Nothing Then
+							target("装入位号") = (" " & target("装入位号") & " ").Replace(" " & positions(i) & " ", " ").trim
 							If a = 0 Then
-								row902("单机量") += row901("单机量")
+								target("单机量") += swapRow("单机量")
 							End If
 							a = 1
 						End If
@@ -900,15 +874,13 @@ Partial Public Module UserCode
 			f92.Filter = "单机量 > 0"
 			f92.Fill()
 
-			Dim rows921 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '配管参数/客户要求'")
-
-			For Each row903 In rows921
-				Dim row904 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & row903("材料编码") & "' And 分工 = '" & row903("分工") & "'", "", 0)
-				If row904 IsNot Nothing Then
-					row904("单机量") += row903("单机量")
-					row904("装入位号") = row904("装入位号") & " " & row903("装入位号")
-				ElseIf row904 Is Nothing Then
-					row903("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '配管参数/客户要求'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 材料编码 = '" & optionRow("材料编码") & "' And 分工 = '" & optionRow("分工") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("单机量") += optionRow("单机量")
+					target("装入位号") = target("装入位号") & " " & optionRow("装入位号")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -928,16 +900,14 @@ Partial Public Module UserCode
 			f51.Filter = "单机量 > 0 and 功能 = '14寸3C(变动)'"
 			f51.Fill()
 
-			Dim rows55 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '14寸3C(变动)'")
-
-			For Each row92 In rows55
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '14寸3C(变动)'")
 				' Matched on the whole position text, not per position. A hit copies only 备注 and
 				' leaves quantity and code unchanged; a miss keeps the row as a new 总清单 line.
-				Dim row93 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 装入位号 = '" & row92("装入位号") & "'", "", 0)
-				If row93 IsNot Nothing Then
-					row93("备注") = row92("备注")
-				ElseIf row93 Is Nothing Then
-					row92("功能") = "总清单"
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 装入位号 = '" & optionRow("装入位号") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("备注") = optionRow("备注")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -955,14 +925,12 @@ Partial Public Module UserCode
 			f511.Filter = "单机量 > 0 and 功能 = '21寸3C(变动)'"
 			f511.Fill()
 
-			Dim rows551 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("临时结果").Select("功能 = '21寸3C(变动)'")
-
-			For Each row921 In rows551
-				Dim row931 = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 装入位号 = '" & row921("装入位号") & "'", "", 0)
-				If row931 IsNot Nothing Then
-					row931("备注") = row921("备注")
-				ElseIf row931 Is Nothing Then
-					row921("功能") = "总清单"
+			For Each optionRow In GlobalProperties.DataTables("临时结果").Select("功能 = '21寸3C(变动)'")
+				Dim target = GlobalProperties.DataTables("临时结果").Find("功能 = '总清单' and 装入位号 = '" & optionRow("装入位号") & "'", "", 0)
+				If target IsNot Nothing Then
+					target("备注") = optionRow("备注")
+				ElseIf target Is Nothing Then
+					optionRow("功能") = "总清单"
 				End If
 			Next
 
@@ -983,10 +951,10 @@ Partial Public Module UserCode
 		End If
 
 		'清单编号的赋值
-		For Each excel0 In GlobalProperties.DataTables("临时结果").Select("物料编码" <> Nothing)
+		For Each dr In GlobalProperties.DataTables("临时结果").Select("物料编码" <> Nothing)
 			' Every stamped row gets the 前工序清单编号 of the current 清单列表 row, so all rows saved from
 			' one run share one list number.
-			excel0("清单编号") = GlobalProperties.Tables("清单列表").Current("前工序清单编号")
+			dr("清单编号") = GlobalProperties.Tables("清单列表").Current("前工序清单编号")
 		Next
 
 		' Copies the finished result after all swaps, remarks and deletions. This is the only
