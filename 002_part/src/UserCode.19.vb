@@ -53,8 +53,7 @@ Partial Public Module UserCode
                 Else
                     ' The copy below reads through Current, so the temporary table's position must
                     ' be on the found row first.
-                    Dim 前壳行Pos As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(前壳行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 前壳行Pos
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(前壳行)
                     ' AddNew makes the new row current, and the six assignments that follow fill
                     ' it.
                     GlobalProperties.Tables("客户后工序清单").AddNew()
@@ -81,8 +80,7 @@ Partial Public Module UserCode
                 If 后壳行 Is Nothing Then
 
                 Else
-                    Dim 后壳行Pos As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(后壳行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 后壳行Pos
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(后壳行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -102,8 +100,7 @@ Partial Public Module UserCode
                 If 电源线组件行 Is Nothing Then
 
                 Else
-                    Dim 电源线行Pos As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(电源线组件行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 电源线行Pos
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(电源线组件行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -122,8 +119,7 @@ Partial Public Module UserCode
                 If 排键行 Is Nothing Then
 
                 Else
-                    Dim 排键PosRow As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(排键行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 排键PosRow
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(排键行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -138,8 +134,7 @@ Partial Public Module UserCode
                 If 按钮行 Is Nothing Then
 
                 Else
-                    Dim 按钮PosRow As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(按钮行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 按钮PosRow
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(按钮行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -154,8 +149,7 @@ Partial Public Module UserCode
                 If AV板行 Is Nothing Then
 
                 Else
-                    Dim AV板PosRow As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(AV板行)
-                    GlobalProperties.Tables("后工序临时结果").Position = AV板PosRow
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(AV板行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -170,8 +164,7 @@ Partial Public Module UserCode
                 If 喇叭行 Is Nothing Then
 
                 Else
-                    Dim 喇叭PosRow As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(喇叭行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 喇叭PosRow
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(喇叭行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -186,8 +179,7 @@ Partial Public Module UserCode
                 If 偏转线行 Is Nothing Then
 
                 Else
-                    Dim 偏转线PosRow As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(偏转线行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 偏转线PosRow
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(偏转线行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -202,8 +194,7 @@ Partial Public Module UserCode
                 If 显像管支撑架行 Is Nothing Then
 
                 Else
-                    Dim 显像管支撑架PosRow As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(显像管支撑架行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 显像管支撑架PosRow
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(显像管支撑架行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -218,8 +209,7 @@ Partial Public Module UserCode
                 If CRT支架行 Is Nothing Then
 
                 Else
-                    Dim CRT支架PosRow As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(CRT支架行)
-                    GlobalProperties.Tables("后工序临时结果").Position = CRT支架PosRow
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(CRT支架行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -234,8 +224,7 @@ Partial Public Module UserCode
                 If 泡沫行 Is Nothing Then
 
                 Else
-                    Dim 泡沫PosRow As Integer = GlobalProperties.Tables("后工序临时结果").FindRow(泡沫行)
-                    GlobalProperties.Tables("后工序临时结果").Position = 泡沫PosRow
+                    GlobalProperties.Tables("后工序临时结果").Position = GlobalProperties.Tables("后工序临时结果").FindRow(泡沫行)
                     GlobalProperties.Tables("客户后工序清单").AddNew()
                     GlobalProperties.Tables("客户后工序清单").Current("材料编码") = GlobalProperties.Tables("后工序临时结果").Current("材料编码")
                     GlobalProperties.Tables("客户后工序清单").Current("材料名称") = GlobalProperties.Tables("后工序临时结果").Current("材料名称")
@@ -283,8 +272,7 @@ Partial Public Module UserCode
                     If 后AV行 Is Nothing Then
 
                     Else
-                        Dim 后AV行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(后AV行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 后AV行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(后AV行)
                         GlobalProperties.Tables("客户后工序清单").Current("单机量") = 4
                     End If
                 End If
@@ -311,65 +299,56 @@ Partial Public Module UserCode
                     If 扎线行 Is Nothing Then
 
                     Else
-                        Dim 扎线行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(扎线行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 扎线行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(扎线行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     Dim 地线行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("[材料名称] = '地线/防波线'", "", 0)
                     If 地线行 Is Nothing Then
 
                     Else
-                        Dim 地线行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(地线行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 地线行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(地线行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     Dim 小包偏转线行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("[材料名称] = '偏转线'", "", 0)
                     If 小包偏转线行 Is Nothing Then
 
                     Else
-                        Dim 偏转线行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(小包偏转线行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 偏转线行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(小包偏转线行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     Dim 胶垫行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("[材料名称] = '胶垫'", "", 0)
                     If 胶垫行 Is Nothing Then
 
                     Else
-                        Dim 胶垫行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(胶垫行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 胶垫行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(胶垫行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     Dim 螺母行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("[材料名称] = '螺母'", "", 0)
                     If 螺母行 Is Nothing Then
 
                     Else
-                        Dim 螺母行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(螺母行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 螺母行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(螺母行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     Dim 铁介子行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("[材料名称] = '铁介子'", "", 0)
                     If 铁介子行 Is Nothing Then
 
                     Else
-                        Dim 铁介子行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(铁介子行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 铁介子行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(铁介子行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     Dim 高压环行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("[材料名称] = '高压环'", "", 0)
                     If 高压环行 Is Nothing Then
 
                     Else
-                        Dim 高压环行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(高压环行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 高压环行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(高压环行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     Dim 小包显像管支撑架行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("[材料名称] = '显像管支撑架'", "", 0)
                     If 小包显像管支撑架行 Is Nothing Then
 
                     Else
-                        Dim 显像管支撑架行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(小包显像管支撑架行)
-
-                        GlobalProperties.Tables("客户后工序清单").Position = 显像管支撑架行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(小包显像管支撑架行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     ' Only the first row whose spec contains 六角 is marked.
@@ -377,9 +356,7 @@ Partial Public Module UserCode
                     If 含六角的行 Is Nothing Then
 
                     Else
-                        Dim 含六角行智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(含六角的行)
-
-                        GlobalProperties.Tables("客户后工序清单").Position = 含六角行智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(含六角的行)
                         GlobalProperties.Tables("客户后工序清单").Current("备注") = "小包"
                     End If
                     ' Unlike the single-row finds above, this marks every 螺钉 row tagged 散包.
@@ -410,8 +387,7 @@ Partial Public Module UserCode
                     Dim 认证电源线组件行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("材料名称 Like '*电源线组件'", "", 0)
                     If 认证电源线组件行 Is Nothing Then
                     Else
-                        Dim 电源线组件智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(认证电源线组件行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 电源线组件智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(认证电源线组件行)
                         GlobalProperties.Tables("客户后工序清单").Current("说明") = "线:宝兴/中永/昌琦/和兴,开关:阳康/金锚"
                     End If
 
@@ -419,8 +395,7 @@ Partial Public Module UserCode
                     Dim 消磁线行 As Foxtable.DataRow = GlobalProperties.DataTables("客户后工序清单").Find("[材料名称] = '消磁线'", "", 0)
                     If 消磁线行 Is Nothing Then
                     Else
-                        Dim 消磁线智能码 As Integer = GlobalProperties.Tables("客户后工序清单").FindRow(消磁线行)
-                        GlobalProperties.Tables("客户后工序清单").Position = 消磁线智能码
+                        GlobalProperties.Tables("客户后工序清单").Position = GlobalProperties.Tables("客户后工序清单").FindRow(消磁线行)
                         GlobalProperties.Tables("客户后工序清单").Current("说明") = "富达/升华/大兴邑"
                     End If
                 End If
