@@ -13,9 +13,9 @@ Public Sub Click_3b9dfcb5(ByVal e As Foxtable.ControlEventArgs)
 	Dim rs1 As List(Of DataRow)
 	Dim fill_1 As Filler
 	Dim fill_2 As Filler
-	Dim Param As SQLCommand
+	Dim cmd As SQLCommand
 	Dim UnitPrice As Double
-	Dim KQdr As DataRow
+	Dim dr As DataRow
 	Dim Amount As Double
 	For Each r In GlobalProperties.Tables("订单成本计算临时表").Rows		
 			If r.Item("前工序清单编号") <> Nothing Then
@@ -53,15 +53,15 @@ Public Sub Click_3b9dfcb5(ByVal e As Foxtable.ControlEventArgs)
 			rs1 = GlobalProperties.DataTables("清单成本计算临时表").Select("[单机量] <> 0 ")
 			
 			If rs1.Count > 0 Then
-				For Each KQdr In rs1
-					Param = New SQLCommand
+				For Each dr In rs1
+					cmd = New SQLCommand
 					' Uses the highest purchase price recorded for the code. Quotes are doubled so
 					' an apostrophe in a code stays inside the literal.
-					Param.CommandText = "Select Max(采购单价) From {物料} Where 代码 = '" & Convert.ToString(KQdr.Item("材料编码")).Replace("'", "''") & "'"
-					Param.ConnectionName = "技术文件"
-					UnitPrice = Param.ExecuteScalar
-					KQdr.Item("单价") = UnitPrice
-					Amount = Amount + KQdr.Item("金额")
+					cmd.CommandText = "Select Max(采购单价) From {物料} Where 代码 = '" & Convert.ToString(dr.Item("材料编码")).Replace("'", "''") & "'"
+					cmd.ConnectionName = "技术文件"
+					UnitPrice = cmd.ExecuteScalar
+					dr.Item("单价") = UnitPrice
+					Amount = Amount + dr.Item("金额")
 				Next
 			End If			
 			r.Item("金额") = Amount

@@ -67,9 +67,9 @@ Partial Module UserCode
 
 
         '单号/机型描述
-        Dim menu As RenderArea
-        menu = New RenderArea
-        menu.Stacking = StackingRulesEnum.InlineLeftToRight
+        Dim area As RenderArea
+        area = New RenderArea
+        area.Stacking = StackingRulesEnum.InlineLeftToRight
 
         t = New RenderText
         ' Captions are read from the form's labels, so the printout matches what the screen shows.
@@ -81,7 +81,7 @@ Partial Module UserCode
         t.Style.Spacing.Right = 1
         t.Style.TextAlignHorz = AlignHorzEnum.Far
         t.Style.TextAlignVert = AlignVertEnum.Center
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
         t = New RenderText
         t.Text = e.Form.Controls("日期").Value
@@ -94,7 +94,7 @@ Partial Module UserCode
         t.Style.TextAlignHorz = AlignHorzEnum.Near
         t.Style.TextAlignVert = AlignVertEnum.Center
         t.Style.Borders.All = New LineDef(0.2, Color.Black)
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
 
         t = New RenderText
@@ -106,7 +106,7 @@ Partial Module UserCode
         t.Style.Spacing.Right = 1
         t.Style.TextAlignHorz = AlignHorzEnum.Far
         t.Style.TextAlignVert = AlignVertEnum.Center
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
 
         t = New RenderText
@@ -122,13 +122,13 @@ Partial Module UserCode
         t.Style.Borders.All = New LineDef(0.2, Color.Black)
 
 
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
-        doc.Body.Children.Add(menu)
+        doc.Body.Children.Add(area)
 
         '制单人/审核人/日期
-        menu = New RenderArea
-        menu.Stacking = StackingRulesEnum.InlineLeftToRight
+        area = New RenderArea
+        area.Stacking = StackingRulesEnum.InlineLeftToRight
 
         t = New RenderText
         t.Text = e.Form.Controls("Label3").TEXT
@@ -139,7 +139,7 @@ Partial Module UserCode
         t.Style.Spacing.Right = 1
         t.Style.TextAlignHorz = AlignHorzEnum.Far
         t.Style.TextAlignVert = AlignVertEnum.Center
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
         t = New RenderText
         t.Text = e.Form.Controls("制单人").Value
@@ -152,7 +152,7 @@ Partial Module UserCode
         t.Style.TextAlignHorz = AlignHorzEnum.Near
         t.Style.TextAlignVert = AlignVertEnum.Center
         t.Style.Borders.All = New LineDef(0.2, Color.Black)
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
         t = New RenderText
         t.Text = e.Form.Controls("Label4").TEXT
@@ -163,7 +163,7 @@ Partial Module UserCode
         t.Style.Spacing.Right = 1
         t.Style.TextAlignHorz = AlignHorzEnum.Far
         t.Style.TextAlignVert = AlignVertEnum.Center
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
 
         t = New RenderText
@@ -178,13 +178,13 @@ Partial Module UserCode
         t.Style.TextAlignHorz = AlignHorzEnum.Near
         t.Style.TextAlignVert = AlignVertEnum.Center
         t.Style.Borders.All = New LineDef(0.2, Color.Black)
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
-        doc.Body.Children.Add(menu)
+        doc.Body.Children.Add(area)
 
         '批准人
-        menu = New RenderArea
-        menu.Stacking = StackingRulesEnum.InlineLeftToRight
+        area = New RenderArea
+        area.Stacking = StackingRulesEnum.InlineLeftToRight
 
         t = New RenderText
         t.Text = e.Form.Controls("Label5").TEXT
@@ -195,7 +195,7 @@ Partial Module UserCode
         t.Style.Spacing.Right = 1
         t.Style.TextAlignHorz = AlignHorzEnum.Far
         t.Style.TextAlignVert = AlignVertEnum.Center
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
         t = New RenderText
         t.Text = e.Form.Controls("批准人").Value
@@ -209,12 +209,12 @@ Partial Module UserCode
         t.Style.TextAlignHorz = AlignHorzEnum.Near
         t.Style.TextAlignVert = AlignVertEnum.Center
         t.Style.Borders.All = New LineDef(0.2, Color.Black)
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
-        doc.Body.Children.Add(menu)
+        doc.Body.Children.Add(area)
 
-        menu = New RenderArea
-        menu.Stacking = StackingRulesEnum.InlineLeftToRight
+        area = New RenderArea
+        area.Stacking = StackingRulesEnum.InlineLeftToRight
 
         t = New RenderText
         t.Text = e.Form.Controls("Label6").TEXT
@@ -226,21 +226,21 @@ Partial Module UserCode
         t.Style.Spacing.Right = 1
         t.Style.TextAlignHorz = AlignHorzEnum.Near
         t.Style.TextAlignVert = AlignVertEnum.Center
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
 
-        doc.Body.Children.Add(menu)
+        doc.Body.Children.Add(area)
         '受控标志
         If e.Form.Controls("受控标志").Visible = True Then
-            Dim toukong As RenderImage
-            toukong = New RenderImage()
-            toukong.Image = Foxtable.GlobalProperties.GetImage("受控标志2.JPG")
-            toukong.X = 150
-            toukong.Y = 35
-            toukong.Width = 54
-            toukong.Height = 23
+            Dim stamp As RenderImage
+            stamp = New RenderImage()
+            stamp.Image = Foxtable.GlobalProperties.GetImage("受控标志2.JPG")
+            stamp.X = 150
+            stamp.Y = 35
+            stamp.Width = 54
+            stamp.Height = 23
             '添加到报表
-            doc.Body.Children.Add(toukong)
+            doc.Body.Children.Add(stamp)
         End If
 
 
@@ -248,13 +248,13 @@ Partial Module UserCode
         myreport = New RenderTable()
 
 
-        Dim t11 As Table = GlobalProperties.Tables("技术文件更改单查询窗口_Table1")
+        Dim tb As Table = GlobalProperties.Tables("技术文件更改单查询窗口_Table1")
 
         Dim columns As List(Of String) = New List(Of String)
 
 
         ' Only visible grid columns are printed, in grid order.
-        For Each cl As Col In t11.Cols
+        For Each cl As Col In tb.Cols
             If cl.Visible Then
                 columns.Add(cl.Name)
             End If
@@ -263,7 +263,7 @@ Partial Module UserCode
 
         ' A table wider than the page carries on onto further pages instead of being cut off.
         myreport.SplitHorzBehavior = SplitBehaviorEnum.Always
-        myreport.Style.Font = t11.Font
+        myreport.Style.Font = tb.Font
         Dim i As Integer, r As Integer
 
         '设置标题
@@ -278,14 +278,14 @@ Partial Module UserCode
             myreport.Cols(4).Width = 13
             myreport.Cols(5).Width = 50
             myreport.Cols(6).Width = 10
-            For r = 0 To t11.Rows.Count - 1
+            For r = 0 To tb.Rows.Count - 1
                 myreport.Cells(0, 0).Text = "序号"
 
                 ' Row r of the grid goes to report row r+1 because row 0 holds the headings; the
                 ' serial number starts at 1.
                 myreport.Cells(r + 1, 0).Text = r + 1
 
-                myreport.Cells(r + 1, i).Text = t11.Rows(r).Item(columns(i - 1))
+                myreport.Cells(r + 1, i).Text = tb.Rows(r).Item(columns(i - 1))
 
             Next r
         Next i
@@ -310,8 +310,8 @@ Partial Module UserCode
         doc.Body.Children.Add(myreport)
 
 
-        menu = New RenderArea
-        menu.Stacking = StackingRulesEnum.InlineLeftToRight
+        area = New RenderArea
+        area.Stacking = StackingRulesEnum.InlineLeftToRight
 
         t = New RenderText
         t.Text = e.Form.Controls("Label7").TEXT
@@ -322,22 +322,22 @@ Partial Module UserCode
         t.Style.Spacing.Right = 1
         t.Style.TextAlignHorz = AlignHorzEnum.Near
         t.Style.TextAlignVert = AlignVertEnum.Center
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
 
-        doc.Body.Children.Add(menu)
+        doc.Body.Children.Add(area)
 
-        menu = New RenderArea
-        menu.Stacking = StackingRulesEnum.InlineLeftToRight
+        area = New RenderArea
+        area.Stacking = StackingRulesEnum.InlineLeftToRight
 
         t = New RenderText
         t.Text = e.Form.Controls("技术要求").TEXT
         t.Width = 200
         t.Style.TextAlignHorz = AlignHorzEnum.Near
 
-        menu.Children.Add(t)
+        area.Children.Add(t)
 
-        doc.Body.Children.Add(menu)
+        doc.Body.Children.Add(area)
         '预览
         doc.Preview()
 

@@ -28,11 +28,11 @@ Partial Public Module UserCode
 
         ' The four branches cover every filled/empty combination of the two list numbers.
         If e.Form.Controls("前工序清单编号").Value Is Nothing And Not e.Form.Controls("后工序清单编号").Value Is Nothing Then
-            Dim Yes As DialogResult
-            Yes = MessageBox.Show("前工序清单没有建立,确定已完成清单创建?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            Dim answer As DialogResult
+            answer = MessageBox.Show("前工序清单没有建立,确定已完成清单创建?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
             ' Answering No leaves the row unlocked and unsaved and the form open.
-            If Yes = DialogResult.Yes Then
+            If answer = DialogResult.Yes Then
                 ' The row is locked and saved before Close, so it is stored before the form goes
                 ' away.
                 Tables("清单列表").Current.Locked = True
@@ -43,10 +43,10 @@ Partial Public Module UserCode
 
         ElseIf Not e.Form.Controls("前工序清单编号").Value Is Nothing And e.Form.Controls("后工序清单编号").Value Is Nothing Then
 
-            Dim Yes As DialogResult
-            Yes = MessageBox.Show("后工序清单没有建立,确定已完成清单创建?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            Dim answer As DialogResult
+            answer = MessageBox.Show("后工序清单没有建立,确定已完成清单创建?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
-            If Yes = DialogResult.Yes Then
+            If answer = DialogResult.Yes Then
                 Tables("清单列表").Current.Locked = True
                 Tables("清单列表").Current.Save()
 
@@ -71,13 +71,13 @@ Partial Public Module UserCode
     Sub MouseDown_534b6796(ByVal e As ControlMouseEventArgs)
 
         Dim combo1 As WinForm.ComboBox = e.Form.Controls("型号")
-        Dim freemark As WinForm.TextBox = e.Form.Controls("清单编号")
-        Dim txt10 As WinForm.TextBox = e.Form.Controls("功能描述")
+        Dim txtListNo As WinForm.TextBox = e.Form.Controls("清单编号")
+        Dim txtFuncDesc As WinForm.TextBox = e.Form.Controls("功能描述")
 
         ' This only warns and does not stop the mouse press; an empty 功能描述 gives the same message.
-        If combo1.Value Is Nothing OrElse freemark.Value Is Nothing Then
+        If combo1.Value Is Nothing OrElse txtListNo.Value Is Nothing Then
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
-        ElseIf txt10.Value Is Nothing Then
+        ElseIf txtFuncDesc.Value Is Nothing Then
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -88,12 +88,12 @@ Partial Public Module UserCode
     Sub SelectedIndexChanged_56f8226d(ByVal e As Foxtable.ControlEventArgs)
 
         Dim combo1 As WinForm.ComboBox = e.Form.Controls("机型")
-        Dim freemark As WinForm.TextBox = e.Form.Controls("清单编号")
+        Dim txtListNo As WinForm.TextBox = e.Form.Controls("清单编号")
 
-        Dim txt10 As WinForm.TextBox = e.Form.Controls("机型描述")
-        If combo1.Value Is Nothing OrElse freemark.Value Is Nothing Then
+        Dim txtModelDesc As WinForm.TextBox = e.Form.Controls("机型描述")
+        If combo1.Value Is Nothing OrElse txtListNo.Value Is Nothing Then
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
-        ElseIf txt10.Value Is Nothing Then
+        ElseIf txtModelDesc.Value Is Nothing Then
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -102,13 +102,13 @@ Partial Public Module UserCode
     Sub MouseDown_56f8226d(ByVal e As ControlMouseEventArgs)
 
         Dim combo1 As WinForm.ComboBox = e.Form.Controls("机型")
-        Dim freemark As WinForm.TextBox = e.Form.Controls("清单编号")
+        Dim txtListNo As WinForm.TextBox = e.Form.Controls("清单编号")
 
-        Dim txt10 As WinForm.TextBox = e.Form.Controls("机型描述")
+        Dim txtModelDesc As WinForm.TextBox = e.Form.Controls("机型描述")
 
-        If combo1.Value Is Nothing OrElse freemark.Value Is Nothing Then
+        If combo1.Value Is Nothing OrElse txtListNo.Value Is Nothing Then
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
-        ElseIf txt10.Value Is Nothing Then
+        ElseIf txtModelDesc.Value Is Nothing Then
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub

@@ -165,7 +165,7 @@ Partial Public Module UserCode
         cmdMax.CommandText = "Select Max(前工序序号) From {清单列表}"
         ' The next number is one above the largest stored number. For example, a maximum of 41
         ' gives sequence 42.
-        Dim maxNo As Integer = CInt(cmdMax.ExecuteScalar)
+        Dim maxNo As Integer = cmdMax.ExecuteScalar
         GlobalProperties.Tables("清单列表").Current("前工序序号") = maxNo + 1
         ' The format "00000" pads to five digits, so 42 becomes WP-KG-JGQ-00042. Numbers above
         ' 99999 come out with six digits.
@@ -444,7 +444,7 @@ Partial Public Module UserCode
     Public Sub Click_7ac6610b(ByVal e As Foxtable.ControlEventArgs)
         ' Edits are saved before the reload replaces the loaded rows.
         GlobalProperties.DataTables("结构清单").Save()
-        ' The table is reloaded for the list number in the text box, so only that list's rows are
+        ' The table is reloaded for the list number in the combo box, so only that list's rows are
         ' shown.
         GlobalProperties.DataTables("结构清单").LoadFilter = "[结构清单编号] = '" & Replace(e.Form.Controls("结构清单编号").value & "", "'", "''") & "'"
         GlobalProperties.DataTables("结构清单").Load(True)

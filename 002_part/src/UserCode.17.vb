@@ -33,16 +33,16 @@ Partial Public Module UserCode
         pd.Body.Children.Add(rt)
 
         Dim rt1 As New C1.C1Preview.RenderTable
-        Dim sqlbbh As New SQLCommand
-        sqlbbh.ConnectionName = "技术文件"
+        Dim cmd As New SQLCommand
+        cmd.ConnectionName = "技术文件"
         ' The print date comes from the 技术文件 database server, not the local clock, so every
         ' workstation prints the same date.
-        sqlbbh.CommandText = "Select GetDate()"
-        Dim 时间3 As Date
-        时间3 = sqlbbh.ExecuteScalar
-        时间3 = 时间3.Date
+        cmd.CommandText = "Select GetDate()"
+        Dim 时间 As Date
+        时间 = cmd.ExecuteScalar
+        时间 = 时间.Date
         ' The time part was dropped just above, so only the date is printed.
-        rt1.Cells(0, 0).Text = "打印时间:" & 时间3
+        rt1.Cells(0, 0).Text = "打印时间:" & 时间
         ' [PageNo] and [PageCount] are filled in per page by C1Preview when it renders, so this
         ' one footer numbers every page.
         rt1.Cells(0, 1).Text = "JH-QR-KG-014A          第[PageNo]页,共[PageCount]页"
@@ -285,54 +285,54 @@ Partial Public Module UserCode
         End If
 
 
-        Dim rt115 As New C1.C1Preview.RenderTable
-        Dim dt4 As Foxtable.Table = GlobalProperties.Tables("清单查询修改_Table1")
-        Dim list6 As New List(Of String)
+        Dim detail As New C1.C1Preview.RenderTable
+        Dim tb As Foxtable.Table = GlobalProperties.Tables("清单查询修改_Table1")
+        Dim columns As New List(Of String)
         ' Only visible grid columns are printed, in the grid's column order. Hiding or reordering
         ' columns changes what lands under the fixed widths below.
-        For Each col5 As Foxtable.Col In dt4.Cols
-            If col5.Visible = True Then
-                list6.Add(col5.Name)
+        For Each col As Foxtable.Col In tb.Cols
+            If col.Visible = True Then
+                columns.Add(col.Name)
             End If
         Next
         ' A table wider than the page is split across pages instead of being clipped.
-        rt115.SplitHorzBehavior = C1.C1Preview.SplitBehaviorEnum.SplitIfNeeded
-        rt115.Style.Font = dt4.Font
+        detail.SplitHorzBehavior = C1.C1Preview.SplitBehaviorEnum.SplitIfNeeded
+        detail.Style.Font = tb.Font
 
-        ' Column 0 holds the serial number, so data column i4 reads list6(i4 - 1). With no visible
+        ' Column 0 holds the serial number, so data column i reads columns(i - 1). With no visible
         ' columns nothing is written, and the table is left empty.
-        For i4 As Integer = 1 To list6.Count
-            rt115.Cells(0, i4).Text = list6(i4 - 1)
-            rt115.Cells(0, i4).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
+        For i As Integer = 1 To columns.Count
+            detail.Cells(0, i).Text = columns(i - 1)
+            detail.Cells(0, i).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
             ' These widths assume the current column layout. Column 3 and any column past 7 are
             ' left at their default width.
-            rt115.Cols(0).Width = 10
-            rt115.Cols(1).Width = 26
-            rt115.Cols(2).Width = 28
-            rt115.Cols(4).Width = 13
-            rt115.Cols(5).Width = 50
-            rt115.Cols(6).Width = 10
-            rt115.Cols(7).Width = 15
+            detail.Cols(0).Width = 10
+            detail.Cols(1).Width = 26
+            detail.Cols(2).Width = 28
+            detail.Cols(4).Width = 13
+            detail.Cols(5).Width = 50
+            detail.Cols(6).Width = 10
+            detail.Cols(7).Width = 15
 
-            For j4 As Integer = 0 To dt4.Rows.Count - 1
+            For j As Integer = 0 To tb.Rows.Count - 1
                 ' "序号" is written only inside the row loop. With zero grid rows, the header row
                 ' has the column names but an empty first cell.
-                rt115.Cells(0, 0).Text = "序号"
-                ' Row 0 is the header, so grid row j4 prints at table row j4 + 1, numbered from 1.
-                rt115.Cells(j4 + 1, 0).Text = j4 + 1
-                rt115.Cells(j4 + 1, i4).Text = dt4.Rows(j4)(list6(i4 - 1))
+                detail.Cells(0, 0).Text = "序号"
+                ' Row 0 is the header, so grid row j prints at table row j + 1, numbered from 1.
+                detail.Cells(j + 1, 0).Text = j + 1
+                detail.Cells(j + 1, i).Text = tb.Rows(j)(columns(i - 1))
             Next
         Next
 
-        rt115.Style.GridLines.All = New C1.C1Preview.LineDef(Color.Gray)
-        rt115.CellStyle.Spacing.All = 0.5
-        rt115.Rows(0).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
+        detail.Style.GridLines.All = New C1.C1Preview.LineDef(Color.Gray)
+        detail.CellStyle.Spacing.All = 0.5
+        detail.Rows(0).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
         ' The first row is marked as a header and repeats at the top of each page.
-        rt115.RowGroups(0, 1).Header = C1.C1Preview.TableHeaderEnum.All
-        rt115.Cols(0).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
-        rt115.Cols(4).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
-        rt115.Cols(6).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
-        pd.Body.Children.Add(rt115)
+        detail.RowGroups(0, 1).Header = C1.C1Preview.TableHeaderEnum.All
+        detail.Cols(0).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
+        detail.Cols(4).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
+        detail.Cols(6).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
+        pd.Body.Children.Add(detail)
 
 
         pd.Preview()

@@ -23,7 +23,7 @@ Partial Public Module UserCode
         doc.Body.Children.Add(text)
 
         '页脚
-        Dim tablename1 As New C1.C1Preview.RenderTable()
+        Dim footer As New C1.C1Preview.RenderTable()
 
         Dim cmd As New Foxtable.SQLCommand()
         cmd.ConnectionName = "技术文件"
@@ -33,15 +33,15 @@ Partial Public Module UserCode
         Dim toDay As Date = cmd.ExecuteScalar()
         ' The time part is dropped, so the footer shows only the date.
         toDay = toDay.Date
-        tablename1.Cells(0, 0).Text = "打印时间:" & toDay
+        footer.Cells(0, 0).Text = "打印时间:" & toDay
         ' [PageNo] and [PageCount] are C1Preview tags that are filled in per page when the
         ' document is rendered.
-        tablename1.Cells(0, 1).Text = "XH-QR-KG-015A          第[PageNo]页,共[PageCount]页"
-        tablename1.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Left
-        tablename1.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Right
-        tablename1.Style.FontSize = 8
+        footer.Cells(0, 1).Text = "XH-QR-KG-015A          第[PageNo]页,共[PageCount]页"
+        footer.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Left
+        footer.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Right
+        footer.Style.FontSize = 8
 
-        doc.PageFooter = tablename1
+        doc.PageFooter = footer
 
         Dim reg1 As New RenderArea
         reg1.Stacking = StackingRulesEnum.InlineLeftToRight
@@ -282,8 +282,8 @@ Partial Public Module UserCode
             table.Cols(4).Width = 13
             table.Cols(5).Width = 50
             table.Cols(6).Width = 21
-            ' Row 0 is the header, so data row r is written to table row r + 1. With no rows or no
-            ' visible columns, nothing is written, not even the 序号 heading.
+            ' Row 0 is the header, so each data row is written one table row lower. With no data
+            ' rows the header keeps its column names, but the 序号 heading is not written.
             For row As Integer = 0 To dt.Rows.Count - 1
                 table.Cells(0, 0).Text = "序号"
                 table.Cells(row + 1, 0).Text = row + 1

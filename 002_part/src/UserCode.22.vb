@@ -22,7 +22,7 @@ Partial Module UserCode
         GlobalProperties.DataTables("基础清单").Save()
         ' Pending edits are saved first, then only rows of the chosen board model are reloaded.
         ' Quotes are doubled so a model name with an apostrophe stays inside the filter string.
-        GlobalProperties.DataTables("基础清单").LoadFilter = "[型号] = '" & Replace(CStr(e.Form.Controls("主板型号").Value), "'", "''") & "'"
+        GlobalProperties.DataTables("基础清单").LoadFilter = "[型号] = '" & Replace(e.Form.Controls("主板型号").Value, "'", "''") & "'"
         GlobalProperties.DataTables("基础清单").Load(True)
 
     End Sub
@@ -69,7 +69,7 @@ Partial Module UserCode
         If e.Form.Controls("技术文件更改单号").value IsNot Nothing Then
             ' The trailing % matches every change notice whose number starts with the entered
             ' text, within the date range.
-            GlobalProperties.DataTables("技术文件更改单列表").LoadFilter = "[日期] >= '" & starttime & "' And [日期] <= '" & stoptime & "' And [技术文件更改单号] Like '" & Replace(CStr(e.Form.Controls("技术文件更改单号").value), "'", "''") & "%" & "'"
+            GlobalProperties.DataTables("技术文件更改单列表").LoadFilter = "[日期] >= '" & starttime & "' And [日期] <= '" & stoptime & "' And [技术文件更改单号] Like '" & Replace(e.Form.Controls("技术文件更改单号").value, "'", "''") & "%" & "'"
             GlobalProperties.DataTables("技术文件更改单列表").Load(True)
         Else
             GlobalProperties.DataTables("技术文件更改单列表").LoadFilter = "[日期] >= '" & starttime & "' And [日期] <= '" & stoptime & "'"

@@ -37,7 +37,7 @@ Partial Public Module UserCode
         ' The date comes from the database server's clock, not the local machine, so every client
         ' prints the same date.
         cmd.CommandText = "Select GetDate()"
-        Dim t As Date = CDate(cmd.ExecuteScalar)
+        Dim t As Date = cmd.ExecuteScalar
         ' The time part is dropped so the footer shows only the day.
         t = t.Date
         tb.Cells(0, 0).Text = "打印时间:" & t
@@ -230,8 +230,6 @@ Partial Public Module UserCode
 
         h = New RenderText
         h.Text = e.Form.Controls("功能描述").Value
-        ' The description box spans both value columns of the rows above: 40 + 30 + 50 minus
-        ' spacing gives about 112.
         h.Width = 112
         h.Style.Spacing.Top = 2
         h.Style.Spacing.Bottom = 5
@@ -345,12 +343,12 @@ Partial Public Module UserCode
     Public Sub MouseDown_b6fc086d(ByVal e As Foxtable.ControlMouseEventArgs)
         'End Cut and fill area -20-08-07 19:10:45-  Do not type or edit lines above this one.
         '在此处输入事件代码，请勿修改或移除上面一行代码
-        Dim CmBxXhValue As Foxtable.WinForm.ComboBox = e.Form.Controls("型号")
-        Dim TxtQdBhValue As Foxtable.WinForm.TextBox = e.Form.Controls("清单编号")
-        Dim TxtGnMsValue As Foxtable.WinForm.TextBox = e.Form.Controls("功能描述")
+        Dim CmBxXh As Foxtable.WinForm.ComboBox = e.Form.Controls("型号")
+        Dim TxtQdBh As Foxtable.WinForm.TextBox = e.Form.Controls("清单编号")
+        Dim TxtGnMs As Foxtable.WinForm.TextBox = e.Form.Controls("功能描述")
         ' Only Nothing values stop the handler. It shows a notice and returns without changing
         ' anything.
-        If CmBxXhValue.Value Is Nothing OrElse TxtQdBhValue.Value Is Nothing OrElse TxtGnMsValue.Value Is Nothing Then
+        If CmBxXh.Value Is Nothing OrElse TxtQdBh.Value Is Nothing OrElse TxtGnMs.Value Is Nothing Then
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
         End If

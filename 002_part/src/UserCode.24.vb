@@ -56,70 +56,70 @@ Partial Public Module UserCode
         DataTables("清单列表").Load(True)
     End Sub
     Public Sub SelectedIndexChanged_bbc84c45(ByVal e As Foxtable.ControlEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
     End Sub
     Public Sub MouseDown_bbc84c45(ByVal e As Foxtable.ControlMouseEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
     End Sub
     Public Sub SelectedIndexChanged_bbdf4e54(ByVal e As Foxtable.ControlEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
     Public Sub MouseDown_bbdf4e54(ByVal e As Foxtable.ControlMouseEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
     End Sub
     Public Sub SelectedIndexChanged_bc332c1f(ByVal e As Foxtable.ControlEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
     Public Sub MouseDown_bc332c1f(ByVal e As Foxtable.ControlMouseEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
@@ -135,8 +135,7 @@ Partial Public Module UserCode
             Dim r As Foxtable.DataRow = DataTables("技术文件更改单列表").Find("[技术文件更改单号] = '" & Replace(Tables("清单列表").Current("技术文件更改单号") & "", "'", "''") & "'")
             ' If Find returns Nothing, the table position is left as it was.
             If r IsNot Nothing Then
-                Dim i As Integer = Tables("技术文件更改单列表").FindRow(r)
-                Tables("技术文件更改单列表").Position = i
+                Tables("技术文件更改单列表").Position = Tables("技术文件更改单列表").FindRow(r)
             End If
             ' The window's AfterLoad reads the list table's Current row, so the position must be
             ' set before Show.
@@ -144,46 +143,46 @@ Partial Public Module UserCode
         End If
     End Sub
     Public Sub SelectedIndexChanged_c0c43714(ByVal e As Foxtable.ControlEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
     Public Sub MouseDown_c0c43714(ByVal e As Foxtable.ControlMouseEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
     End Sub
     Public Sub SelectedIndexChanged_c14cbf55(ByVal e As Foxtable.ControlEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
     Public Sub MouseDown_c14cbf55(ByVal e As Foxtable.ControlMouseEventArgs)
-        Dim 清单编号, 功能描述 As WinForm.TextBox
+        Dim 清单编号, 机型描述 As WinForm.TextBox
         Dim 机型 As WinForm.ComboBox
         机型 = e.Form.Controls("机型")
         清单编号 = e.Form.Controls("清单编号")
-        功能描述 = e.Form.Controls("机型描述")
-        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 功能描述.Value IsNot Nothing Then
+        机型描述 = e.Form.Controls("机型描述")
+        If 机型.Value IsNot Nothing AndAlso 清单编号.Value IsNot Nothing AndAlso 机型描述.Value IsNot Nothing Then
         Else
             MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If

@@ -29,25 +29,25 @@ Partial Public Module UserCode
 		render.Style.TextAlignHorz = AlignHorzEnum.Center
 		doc.Body.Children.Add(render)
 
-		Dim svdtl As New RenderTable()
-		Dim dt As SQLCommand
-		dt = New SQLCommand
-		dt.ConnectionName = "技术文件"
-		dt.CommandText = "Select GetDate()"
+		Dim footer As New RenderTable()
+		Dim cmd As SQLCommand
+		cmd = New SQLCommand
+		cmd.ConnectionName = "技术文件"
+		cmd.CommandText = "Select GetDate()"
 		' The date comes from the database server on the 技术文件 connection, not the client clock.
 		' The time part is dropped, so the footer shows only the day.
-		Dim cmdRes As Date = dt.ExecuteScalar
+		Dim cmdRes As Date = cmd.ExecuteScalar
 		cmdRes = cmdRes.Date
-		svdtl.Cells(0, 0).Text = "打印时间:" & cmdRes
+		footer.Cells(0, 0).Text = "打印时间:" & cmdRes
 		' [PageNo] and [PageCount] are C1Preview tags filled in per page at render time. The text
 		' before them prints literally.
-		svdtl.Cells(0, 1).Text = "JH-QR-KG-016A          第[PageNo]页,共[PageCount]页"
-		svdtl.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Near
-		svdtl.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Far
-		svdtl.Style.FontSize = 8.0
+		footer.Cells(0, 1).Text = "JH-QR-KG-016A          第[PageNo]页,共[PageCount]页"
+		footer.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Near
+		footer.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Far
+		footer.Style.FontSize = 8.0
 
 		' As the page footer, this table repeats on every printed page.
-		doc.PageFooter = svdtl
+		doc.PageFooter = footer
 
 		Dim pnlMain As New RenderArea()
 		pnlMain.Stacking = StackingRulesEnum.Horizontal
@@ -220,13 +220,13 @@ Partial Public Module UserCode
 		Dim rtl As New RenderTable()
 		Dim dtl As Table = GlobalProperties.Tables("技术文件更改单查询窗口_Table1")
 
-		Dim dict As New List(Of String)
+		Dim colNames As New List(Of String)
 
 		' Only visible grid columns are printed, in grid order. Hiding a column in the grid
 		' removes it from the printout.
 		For Each dataCol As Col In dtl.Cols
 			If dataCol.Visible = True Then
-				dict.Add(dataCol.Name)
+				colNames.Add(dataCol.Name)
 			End If
 		Next
 
@@ -234,11 +234,11 @@ Partial Public Module UserCode
 		rtl.SplitHorzBehavior = SplitBehaviorEnum.SplitIfNeeded
 		rtl.Style.Font = dtl.Font
 
-		' Printed column i holds grid column dict(i - 1), and column 0 is kept for the row number.
+		' Printed column i holds grid column colNames(i - 1), and column 0 is kept for the row number.
 		' With three visible columns, printed columns 1 to 3 hold them. With none visible, this
 		' loop never runs, so no header or rows are written.
-		For i As Integer = 1 To dict.Count
-			rtl.Cells(0, i).Text = dict(i - 1)
+		For i As Integer = 1 To colNames.Count
+			rtl.Cells(0, i).Text = colNames(i - 1)
 			rtl.Cells(0, i).Style.TextAlignHorz = AlignHorzEnum.Center
 			' Widths are set by position, not by field name. Reordering or hiding grid columns
 			' changes which field gets which width.
@@ -255,7 +255,7 @@ Partial Public Module UserCode
 				rtl.Cells(j + 1, 0).Text = j + 1
 				' Values are looked up by column name, so the printed header and its data always
 				' match.
-				rtl.Cells(j + 1, i).Text = dtl.Rows(j)(dict(i - 1))
+				rtl.Cells(j + 1, i).Text = dtl.Rows(j)(colNames(i - 1))
 			Next
 		Next
 

@@ -36,7 +36,7 @@ Partial Public Module UserCode
         ' The print date comes from the database server's clock, not the workstation's, so every
         ' client stamps the same day.
         command.CommandText = "Select GetDate()"
-        Dim CD As Date = CDate(command.ExecuteScalar)
+        Dim CD As Date = command.ExecuteScalar
         ' Drops the time part, so the footer shows only the day.
         CD = CD.Date
         Table.Cells(0, 0).Text = "打印时间:" & CD
@@ -315,8 +315,7 @@ Partial Public Module UserCode
         Dim TypeDes As Foxtable.WinForm.TextBox = e.Form.Controls("机型描述")
         ' The check is for Nothing only. It warns but does not undo the selection.
         If TypeNamecombobox.Value Is Nothing OrElse BachNo.Value Is Nothing OrElse TypeDes.Value Is Nothing Then
-            Dim strMsg As String = "请先输入完整清单信息"
-            MessageBox.Show(strMsg, "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If
 
@@ -328,8 +327,7 @@ Partial Public Module UserCode
         Dim TypeDes As Foxtable.WinForm.TextBox = e.Form.Controls("机型描述")
         ' Same check as on selection change. The click goes ahead after the message.
         If TypeNamecombobox.Value Is Nothing OrElse BachNo.Value Is Nothing OrElse TypeDes.Value Is Nothing Then
-            Dim strMsg As String = "请先输入完整清单信息"
-            MessageBox.Show(strMsg, "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("请先输入完整清单信息", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If
     End Sub

@@ -208,12 +208,12 @@ Partial Public Module UserCode
       ' open. Both bounds are inclusive.
       Dim StartDate, FinalDate As Date
       If e.Form.Controls("起始日期").value IsNot Nothing Then
-        StartDate = Ctype(e.Form.Controls("起始日期").value, Date)
+        StartDate = e.Form.Controls("起始日期").value
       Else
         StartDate = #1/1/2000#
       End If
       If e.Form.Controls("终止日期").value IsNot Nothing Then
-        FinalDate = Ctype(e.Form.Controls("终止日期").value, Date)
+        FinalDate = e.Form.Controls("终止日期").value
       Else
         FinalDate = #1/1/2100#
       End If

@@ -8,7 +8,6 @@ Partial Public Module UserCode
 ''' </summary>
 Public Sub ValueChanged_44d3d9e0(ByVal e As Foxtable.ControlEventArgs)
 	Dim dr As DataRow
-	Dim current As Integer
 	
 	GlobalProperties.DataTables("技术文件更改单列表").LoadFilter = "[技术文件更改单号] = '" & Convert.ToString(e.Form.Controls("更改单号").value).Replace("'", "''") & "'"
 	GlobalProperties.DataTables("技术文件更改单列表").Load(true)
@@ -16,8 +15,7 @@ Public Sub ValueChanged_44d3d9e0(ByVal e As Foxtable.ControlEventArgs)
 	dr = GlobalProperties.DataTables("技术文件更改单列表").Find("[技术文件更改单号] = '" & Convert.ToString(e.Form.Controls("更改单号").value).Replace("'", "''") & "'")
 	
 	If dr IsNot Nothing Then
-		current = GlobalProperties.Tables("技术文件更改单列表").FindRow(dr)
-		GlobalProperties.Tables("技术文件更改单列表").Position = current
+		GlobalProperties.Tables("技术文件更改单列表").Position = GlobalProperties.Tables("技术文件更改单列表").FindRow(dr)
 		' Cleared first so rows from an earlier change order do not stay mixed in.
 		GlobalProperties.DataTables("客户清单生成器_配管参数/客户要求").DataRows.Clear(TRUE)
 		GlobalProperties.Tables("客户清单生成器_配管参数/客户要求").Fill("Select * From {技术文件更改} where [更改单号] = '" & Convert.ToString(e.Form.Controls("更改单号").value).Replace("'", "''") & "'", "技术文件", TRUE)

@@ -90,9 +90,9 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub SelectedIndexChanged_054916cb(ByVal e As Foxtable.ControlEventArgs)
-        Dim cmb As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("机型"), Foxtable.WinForm.ComboBox)
-        Dim qd As Foxtable.WinForm.TextBox = CType(e.Form.Controls("清单编号"), Foxtable.WinForm.TextBox)
-        Dim jxms As Foxtable.WinForm.TextBox = CType(e.Form.Controls("机型描述"), Foxtable.WinForm.TextBox)
+        Dim cmb As Foxtable.WinForm.ComboBox = e.Form.Controls("机型")
+        Dim qd As Foxtable.WinForm.TextBox = e.Form.Controls("清单编号")
+        Dim jxms As Foxtable.WinForm.TextBox = e.Form.Controls("机型描述")
 
         ' The message shows when any of 机型, 清单编号 or 机型描述 is empty; only when all three are filled
         ' does the handler return quietly.
@@ -105,9 +105,9 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub MouseDown_054916cb(ByVal e As Foxtable.ControlMouseEventArgs)
-        Dim cmb As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("机型"), Foxtable.WinForm.ComboBox)
-        Dim qd As Foxtable.WinForm.TextBox = CType(e.Form.Controls("清单编号"), Foxtable.WinForm.TextBox)
-        Dim jxms As Foxtable.WinForm.TextBox = CType(e.Form.Controls("机型描述"), Foxtable.WinForm.TextBox)
+        Dim cmb As Foxtable.WinForm.ComboBox = e.Form.Controls("机型")
+        Dim qd As Foxtable.WinForm.TextBox = e.Form.Controls("清单编号")
+        Dim jxms As Foxtable.WinForm.TextBox = e.Form.Controls("机型描述")
 
         If cmb.Value Is Nothing OrElse qd.Value Is Nothing Then
         ElseIf jxms.Value Is Nothing Then
@@ -118,9 +118,9 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub SelectedIndexChanged_077d50ab(ByVal e As Foxtable.ControlEventArgs)
-        Dim cmb As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("机型"), Foxtable.WinForm.ComboBox)
-        Dim qd As Foxtable.WinForm.TextBox = CType(e.Form.Controls("清单编号"), Foxtable.WinForm.TextBox)
-        Dim jxms As Foxtable.WinForm.TextBox = CType(e.Form.Controls("机型描述"), Foxtable.WinForm.TextBox)
+        Dim cmb As Foxtable.WinForm.ComboBox = e.Form.Controls("机型")
+        Dim qd As Foxtable.WinForm.TextBox = e.Form.Controls("清单编号")
+        Dim jxms As Foxtable.WinForm.TextBox = e.Form.Controls("机型描述")
 
         If cmb.Value Is Nothing OrElse qd.Value Is Nothing Then
         ElseIf jxms.Value Is Nothing Then
@@ -131,9 +131,9 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub MouseDown_077d50ab(ByVal e As Foxtable.ControlMouseEventArgs)
-        Dim cmb As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("机型"), Foxtable.WinForm.ComboBox)
-        Dim qd As Foxtable.WinForm.TextBox = CType(e.Form.Controls("清单编号"), Foxtable.WinForm.TextBox)
-        Dim jxms As Foxtable.WinForm.TextBox = CType(e.Form.Controls("机型描述"), Foxtable.WinForm.TextBox)
+        Dim cmb As Foxtable.WinForm.ComboBox = e.Form.Controls("机型")
+        Dim qd As Foxtable.WinForm.TextBox = e.Form.Controls("清单编号")
+        Dim jxms As Foxtable.WinForm.TextBox = e.Form.Controls("机型描述")
 
         If cmb.Value Is Nothing OrElse qd.Value Is Nothing Then
         ElseIf jxms.Value Is Nothing Then
@@ -156,8 +156,8 @@ Partial Public Module UserCode
         m_Text.Style.TextAlignHorz = AlignHorzEnum.Center
         Doc.Body.Children.Add(m_Text)
 
-        Dim m_Array As New RenderArea
-        m_Array.Stacking = StackingRulesEnum.InlineLeftToRight '横向排放
+        Dim m_Area As New RenderArea
+        m_Area.Stacking = StackingRulesEnum.InlineLeftToRight '横向排放
 
         m_Text = New RenderText
         m_Text.Text = e.Form.Controls("Label1").TEXT
@@ -168,7 +168,7 @@ Partial Public Module UserCode
         m_Text.Style.Spacing.Right = 1
         m_Text.Style.TextAlignHorz = AlignHorzEnum.Far
         m_Text.Style.TextAlignVert = AlignVertEnum.Center
-        m_Array.Children.Add(m_Text)
+        m_Area.Children.Add(m_Text)
 
         m_Text = New RenderText
         m_Text.Text = e.Form.Controls("生产日期").Value
@@ -181,12 +181,12 @@ Partial Public Module UserCode
         m_Text.Style.TextAlignHorz = AlignHorzEnum.Near
         m_Text.Style.TextAlignVert = AlignVertEnum.Center
         m_Text.Style.Borders.All = New LineDef(0.2, System.Drawing.Color.Black)
-        m_Array.Children.Add(m_Text)
+        m_Area.Children.Add(m_Text)
 
-        Doc.Body.Children.Add(m_Array)
+        Doc.Body.Children.Add(m_Area)
 
-        m_Array = New RenderArea
-        m_Array.Stacking = StackingRulesEnum.InlineLeftToRight '横向排放
+        m_Area = New RenderArea
+        m_Area.Stacking = StackingRulesEnum.InlineLeftToRight '横向排放
 
         m_Text = New RenderText
         m_Text.Text = "生产计划:"
@@ -197,9 +197,9 @@ Partial Public Module UserCode
         m_Text.Style.Spacing.Right = 1
         m_Text.Style.TextAlignHorz = AlignHorzEnum.Near
         m_Text.Style.TextAlignVert = AlignVertEnum.Center
-        m_Array.Children.Add(m_Text)
+        m_Area.Children.Add(m_Text)
 
-        Doc.Body.Children.Add(m_Array)
+        Doc.Body.Children.Add(m_Area)
 
         Dim m_Table As New RenderTable
         Dim tb As Foxtable.Table
@@ -247,8 +247,8 @@ Partial Public Module UserCode
         m_Table.Cols(6).Style.TextAlignHorz = AlignHorzEnum.Center
         Doc.Body.Children.Add(m_Table)
 
-        m_Array = New RenderArea
-        m_Array.Stacking = StackingRulesEnum.InlineLeftToRight '横向排放
+        m_Area = New RenderArea
+        m_Area.Stacking = StackingRulesEnum.InlineLeftToRight '横向排放
 
         m_Text = New RenderText
         m_Text.Text = "发料清单:"
@@ -259,9 +259,9 @@ Partial Public Module UserCode
         m_Text.Style.Spacing.Right = 1
         m_Text.Style.TextAlignHorz = AlignHorzEnum.Near
         m_Text.Style.TextAlignVert = AlignVertEnum.Center
-        m_Array.Children.Add(m_Text)
+        m_Area.Children.Add(m_Text)
 
-        Doc.Body.Children.Add(m_Array)
+        Doc.Body.Children.Add(m_Area)
 
         m_Table = New RenderTable
         Dim tb1 As Foxtable.Table
@@ -314,22 +314,21 @@ Partial Public Module UserCode
         Else
             ' Move the mapping table onto the found row, because the lines below read 结构清单编号 from
             ' its Current row rather than from Row.
-            Dim i As Integer = Tables("机壳结构清单对应表").FindRow(Row)
-            Tables("机壳结构清单对应表").Position = i
+            Tables("机壳结构清单对应表").Position = Tables("机壳结构清单对应表").FindRow(Row)
             ' Only the structure list for this number is loaded, so every drop-down filled from
             ' 结构清单 below offers only this structure's parts.
             DataTables("结构清单").LoadFilter = "[结构清单编号] = '" & Replace(Tables("机壳结构清单对应表").Current("结构清单编号") & "", "'", "''") & "'"
             DataTables("结构清单").Load(True)
 
-            Dim cmbhkxh As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("后壳型号"), Foxtable.WinForm.ComboBox)
-            Dim cmbpjxh As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("排键型号"), Foxtable.WinForm.ComboBox)
-            Dim cmban As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("按钮型号"), Foxtable.WinForm.ComboBox)
-            Dim cmbavxh As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("AV板型号"), Foxtable.WinForm.ComboBox)
-            Dim cmblbxh As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("喇叭型号"), Foxtable.WinForm.ComboBox)
-            Dim cmbpzxxh As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("偏转线型号"), Foxtable.WinForm.ComboBox)
-            Dim cmbzcjxh As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("显像管支撑架型号"), Foxtable.WinForm.ComboBox)
-            Dim cmbzjjxh As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("CRT支架型号"), Foxtable.WinForm.ComboBox)
-            Dim cmbpmxh As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("泡沫型号"), Foxtable.WinForm.ComboBox)
+            Dim cmbhkxh As Foxtable.WinForm.ComboBox = e.Form.Controls("后壳型号")
+            Dim cmbpjxh As Foxtable.WinForm.ComboBox = e.Form.Controls("排键型号")
+            Dim cmban As Foxtable.WinForm.ComboBox = e.Form.Controls("按钮型号")
+            Dim cmbavxh As Foxtable.WinForm.ComboBox = e.Form.Controls("AV板型号")
+            Dim cmblbxh As Foxtable.WinForm.ComboBox = e.Form.Controls("喇叭型号")
+            Dim cmbpzxxh As Foxtable.WinForm.ComboBox = e.Form.Controls("偏转线型号")
+            Dim cmbzcjxh As Foxtable.WinForm.ComboBox = e.Form.Controls("显像管支撑架型号")
+            Dim cmbzjjxh As Foxtable.WinForm.ComboBox = e.Form.Controls("CRT支架型号")
+            Dim cmbpmxh As Foxtable.WinForm.ComboBox = e.Form.Controls("泡沫型号")
 
             '机壳支座
             cmbhkxh.ComboList = DataTables("机壳结构清单对应表").GetComboListString("后壳型号", "[结构清单编号] = '" & Replace(Tables("机壳结构清单对应表").Current("结构清单编号") & "", "'", "''") & "'", "")
