@@ -3,7 +3,7 @@ Imports Foxtable
 Imports C1.C1Preview
 
 Partial Public Module UserCode
-    Public Sub [Click_aa7f0427](ByVal e As Foxtable.ControlEventArgs)
+    Public Sub Click_aa7f0427(ByVal e As Foxtable.ControlEventArgs)
         Dim doc As New PrintDoc()
         doc.PageSetting.LeftMargin = 5
         doc.PageSetting.RightMargin = 5
@@ -317,14 +317,14 @@ Partial Public Module UserCode
 
     End Sub
 
-    Public Sub [AfterLoad_ad087c72](ByVal e As Foxtable.FormEventArgs)
+    Public Sub AfterLoad_ad087c72(ByVal e As Foxtable.FormEventArgs)
         ' Each time the form loads, this filter replaces any earlier one, and only change-order
         ' rows whose [_Identify] is null are fetched.
         GlobalProperties.DataTables("技术文件更改单列表").LoadFilter = "[_Identify] is null"
         GlobalProperties.DataTables("技术文件更改单列表").Load(True)
     End Sub
 
-    Public Sub [SelectedIndexChanged_ad189cba](ByVal e As Foxtable.ControlEventArgs)
+    Public Sub SelectedIndexChanged_ad189cba(ByVal e As Foxtable.ControlEventArgs)
         Dim typeName As Foxtable.WinForm.ComboBox = e.Form.Controls("机型")
         Dim listNumber As Foxtable.WinForm.TextBox = e.Form.Controls("清单编号")
         Dim typeDescribe As Foxtable.WinForm.TextBox = e.Form.Controls("机型描述")
@@ -339,7 +339,7 @@ Partial Public Module UserCode
     ''' This repeats the SelectedIndexChanged check so the warning appears as soon as the combo box
     ''' is clicked. Keep the two checks in step.
     ''' </summary>
-    Public Sub [MouseDown_ad189cba](ByVal e As Foxtable.ControlMouseEventArgs)
+    Public Sub MouseDown_ad189cba(ByVal e As Foxtable.ControlMouseEventArgs)
         Dim typeName As Foxtable.WinForm.ComboBox = e.Form.Controls("机型")
         Dim listNumber As Foxtable.WinForm.TextBox = e.Form.Controls("清单编号")
         Dim typeDescribe As Foxtable.WinForm.TextBox = e.Form.Controls("机型描述")
